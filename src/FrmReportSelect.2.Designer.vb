@@ -1,0 +1,49 @@
+Partial Class FrmReportSelect
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents DateiToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BeendenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TSBtnQuit As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents btnAufbereitenCSV As System.Windows.Forms.Button
+    Friend WithEvents TreeAuswertungen As System.Windows.Forms.TreeView
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents GrpAuswertung As System.Windows.Forms.GroupBox
+    Friend WithEvents GrpParameter As System.Windows.Forms.GroupBox
+    Friend WithEvents cbandor6 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam7 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbvalue7 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop7 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbandor5 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam6 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbvalue6 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop6 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbandor4 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbandor3 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbandor2 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbandor1 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam5 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam4 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam3 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam2 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbparam1 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents cbvalue5 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop5 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbvalue4 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop4 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbvalue3 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop3 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbvalue2 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop2 As System.Windows.Forms.ComboBox
+    Friend WithEvents lblTitelWert As System.Windows.Forms.Label
+    Friend WithEvents lblTitelOperator As System.Windows.Forms.Label
+    Friend WithEvents lblParamTitel As System.Windows.Forms.Label
+    Friend WithEvents cbvalue1 As System.Windows.Forms.ComboBox
+    Friend WithEvents cbop1 As System.Windows.Forms.ComboBox
+    Friend WithEvents BtnAufbereitenCR As System.Windows.Forms.Button
+    Friend WithEvents BtnInitParam As System.Windows.Forms.Button
+    Friend WithEvents BtnParamDel6 As System.Windows.Forms.Button
+    Friend WithEvents BtnParamDel5 As System.Windows.Forms.Button
+End Class

@@ -1,0 +1,13 @@
+Namespace QUAVAREL.VV.DB
+Public Interface ICommonDBAccess
+    Function Insert() As Boolean
+    Function Update() As Boolean
+    Function Delete() As Boolean
+    Function SelectOne() As DataTable
+    Function SelectAll() As DataTable
+End Interface
+
+Public Enum LLBLError
+    AllOk = 0
+End Enum
+End Namespace
