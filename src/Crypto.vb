@@ -11,7 +11,7 @@ Module Crypto
             For i = 1 To Len(strText)
                 c = Asc(Mid$(strText, i, 1))
                 c = c + Asc(Mid$(strPwd, (i Mod Len(strPwd)) + 1, 1))
-                strBuff = strBuff & Chr$(c And &HFF)
+                strBuff = strBuff & Chr(c And &HFF)
             Next
             EncryptText = strBuff
         Else
@@ -30,7 +30,7 @@ Module Crypto
             For i = 1 To Len(strText)
                 c = Asc(Mid$(strText, i, 1))
                 c = c - Asc(Mid$(strPwd, (i Mod Len(strPwd)) + 1, 1))
-                strBuff = strBuff & Chr$(c And &HFF)
+                strBuff = strBuff & Chr(c And &HFF)
             Next
             DecryptText = strBuff
         Else
