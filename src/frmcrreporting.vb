@@ -171,6 +171,21 @@ Public Class frmcrreporting
         Result &= "'"
         Return Result
     End Function
+    ''' <summary>
+    ''' Points the data source connection of each subreport at LoginInfo, as
+    ''' frmReportViewer.show_reportWithParameter does for its subreports.
+    ''' </summary>
+    Private Sub DBConnection_SubReports(ByVal report As ReportDocument)
+        For Each section As Section In report.ReportDefinition.Sections
+            For Each obj As ReportObject In section.ReportObjects
+                If obj.Kind = ReportObjectKind.SubreportObject Then
+                    Dim subreport As SubreportObject = obj
+                    subreport.OpenSubreport(subreport.SubreportName).DataSourceConnections(0).SetConnection(LoginInfo.Server, LoginInfo.Db, LoginInfo.UserId, LoginInfo.Password)
+                End If
+            Next
+        Next
+    End Sub
+
     Private Sub BeendenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BeendenToolStripMenuItem.Click
         Me.Close()
     End Sub
