@@ -8,9 +8,10 @@ CREATE TABLE dbo.auswertung (
   auswertungnr int PRIMARY KEY, sql text NOT NULL,
   txp_auswertung boolean NOT NULL DEFAULT false, cr_report boolean NOT NULL, csv_report boolean NOT NULL);
 
--- The report tree: folders have auswertungnr 0, roots have parentid 0.
+-- The report tree: folders have auswertungnr 0, roots have parentid 0; the row with id 0 and no
+-- parent, never shown, is the parent that the tree's relation needs for the roots.
 CREATE TABLE dbo.auswertung_baum (
-  id int PRIMARY KEY, parentid int NOT NULL, bezeichnung text NOT NULL,
+  id int PRIMARY KEY, parentid int, bezeichnung text NOT NULL,
   auswertungnr int NOT NULL DEFAULT 0, beschreibung text NOT NULL DEFAULT '');
 
 CREATE TABLE dbo.mitarbeiter_auswertung (mitarbeiternr int, auswertungnr int, PRIMARY KEY (mitarbeiternr, auswertungnr));
@@ -31,7 +32,7 @@ CREATE TABLE dbo.tooltip (formularname text, controlname text, tooltip text, akt
 
 CREATE TABLE dbo.security (mitarbeiternr int, form text, object text, enabled boolean, visible boolean);
 
-CREATE TABLE dbo.oe (id int PRIMARY KEY, parentid int NOT NULL, bezeichnung text NOT NULL, imageindex int NOT NULL,
+CREATE TABLE dbo.oe (id int PRIMARY KEY, parentid int, bezeichnung text NOT NULL, imageindex int NOT NULL,
   erweitertesuche text NOT NULL DEFAULT '', gueltig_ab date NOT NULL DEFAULT '2000-01-01');
 
 CREATE TABLE dbo.oe_mitarbeiter (id int PRIMARY KEY, oe int NOT NULL, name text NOT NULL);
@@ -148,6 +149,7 @@ INSERT INTO dbo.auswertung VALUES
   (5, 'dbo.rpt_auftraege', false, false, true);
 
 INSERT INTO dbo.auswertung_baum VALUES
+  (0, NULL, '(Wurzel)', 0, ''),
   (1, 0, 'Verkauf', 0, 'Auswertungen des Verkaufs'),
   (2, 1, 'Aufträge', 1, 'Alle Aufträge mit Filter'),
   (3, 1, 'Umsatz nach Kunde', 2, 'Umsatz je Kunde als Crystal-Report'),
@@ -189,6 +191,7 @@ INSERT INTO dbo.tooltip VALUES
 INSERT INTO dbo.security VALUES (1, 'FrmReportSelect', 'checkboxprintparam', false, true);
 
 INSERT INTO dbo.oe VALUES
+  (0, NULL, '(Wurzel)', 0, ''),
   (1, 0, 'Geschäftsleitung', 0, 'GL'), (3, 1, 'Verkauf', 2, 'Vertrieb'), (7, 3, 'Innendienst', 2, ''),
   (12, 1, 'Einkauf', 2, 'Beschaffung');
 INSERT INTO dbo.oe_mitarbeiter VALUES (101, 3, 'Anna Meier'), (102, 12, 'Beat Keller');
