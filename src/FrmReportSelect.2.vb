@@ -61,10 +61,9 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
 
         Else
 
-            ' If the WHERE clause was changed, it is kept and not rebuilt from the parameters.
-            If Not WhereModified Then
-                Call Get_SQLWhere()
-            End If
+            ' If the WHERE clause was changed, Get_SQLWhere keeps it and does not rebuild it from the
+            ' parameters.
+            Call Get_SQLWhere()
 
             Auswertungsdaten = auswertungen.Get_Auswertungsdaten(auswertungen.Auswertung.sSQL.Value, ParamCollection)
 
@@ -98,9 +97,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
 
         Else
 
-            If Not WhereModified Then
-                Call Get_SQLWhere()
-            End If
+            Call Get_SQLWhere()
 
             Auswertungsdaten = auswertungen.Get_Auswertungsdaten(auswertungen.Auswertung.sSQL.Value, ParamCollection)
             Dim newfrmAuswertung As New frmcrreporting(Auswertungsdaten, auswertungen.Auswertung.iAuswertungNr.Value, auswertungen, checkboxprintparam.Checked, CurrentUser)
@@ -120,9 +117,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
 
     Private Sub TXP_Auswertung()
 
-        If Not WhereModified Then
-            Call Get_SQLWhere()
-        End If
+        Call Get_SQLWhere()
 
         Auswertungsdaten = auswertungen.Get_Auswertungsdaten(auswertungen.Auswertung.sSQL.Value, ParamCollection, True)
 
@@ -136,9 +131,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
 
     Private Sub TXP_AuswertungCR()
 
-        If Not WhereModified Then
-            Call Get_SQLWhere()
-        End If
+        Call Get_SQLWhere()
 
         Auswertungsdaten = auswertungen.Get_Auswertungsdaten(auswertungen.Auswertung.sSQL.Value, ParamCollection, True)
 

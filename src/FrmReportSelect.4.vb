@@ -17,6 +17,8 @@ Partial Public Class FrmReportSelect
         ParamCollection.Clear()
         auswertungen.ParamCollection.Clear()
 
+        ' A hand-edited WHERE clause is kept; the rows still give the fixed parameters.
+        Dim HandWhere As String = SQLWhere
         SQLWhere = ""
 
         Dim FullParam As String
@@ -188,6 +190,8 @@ Partial Public Class FrmReportSelect
                 SQLWhere = "(" & SQLWhere & ") AND ForUserID='" & Replace(Get_Username(), "'", "''") & "'"
             End If
         End If
+
+        If WhereModified Then SQLWhere = HandWhere
 
         ' Set SQLWhere on rpt
         If SQLWhere <> "" Then

@@ -9,7 +9,7 @@ Namespace CrystalDecisions.Windows.Forms
         Inherits UserControl
 
         Public ReadOnly Formulas As New TextBox With {.Dock = DockStyle.Top, .Multiline = True, .ReadOnly = True, .Height = 60}
-        Public ReadOnly Rows As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True}
+        Public ReadOnly Rows As New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False}
         Private m_source As Object
 
         Public Sub New()

@@ -178,6 +178,13 @@ INSERT INTO dbo.auswertungparameter VALUES
   (4, 1, 'Ab', true, '>=', '@FIRSTOFLASTYEAR', false, '>=', '', 'Datum', 'datum', '@von'),
   (4, 2, 'Kunde', false, '', '', true, '=', '', 'VARCHAR', 'kunde', '');
 
+-- A saved parameter set: sections and/or|parameter|operator|value, each "row~text;" in the
+-- order in which the window holds its boxes.
+INSERT INTO dbo.mitarbeiter_auswertungsparameter (mitarbeiternr, auswertungnr, beschreibung, parameterdaten,
+  titelzeile1, titelzeile2, paramprint, sqlwhere) VALUES
+  (1, 2, 'Meier dieses Jahr', '6~;5~;4~;3~;2~;1~;|7~;6~;5~;4~;3~;2~Kunde;1~Zeitraum;|7~;6~;5~;4~;3~;2~=;1~=;|7~;6~;5~;4~;3~;2~Meier AG;1~Aktuelles Jahr;',
+   'Umsatz Meier', '', true, '');
+
 INSERT INTO dbo.dokument VALUES
   (2, 'Umsatz.rpt', convert_to(E'Formula Titel1\nFormula Titel2\nFormula Param1\nParameter @Firma\nSubreport Details\n', 'UTF8')),
   (3, 'Stunden.rpt', convert_to(E'Formula Titel1\nFormula Titel2\nFormula Param1\n', 'UTF8'));
