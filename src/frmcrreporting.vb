@@ -171,6 +171,7 @@ Public Class frmcrreporting
         Result &= "'"
         Return Result
     End Function
+
     ''' <summary>
     ''' Points the data source connection of each subreport at LoginInfo, as
     ''' frmReportViewer.show_reportWithParameter does for its subreports.
