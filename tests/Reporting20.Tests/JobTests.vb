@@ -17,7 +17,8 @@ Public Class JobTests
         Assert.Equal("Parameter unter einer Bezeichnung sichern", tips.GetToolTip(f.btnSave))
         Assert.Equal("Titelzeile des Crystal-Reports", tips.GetToolTip(f.txtTitel2))
         Assert.Equal("", tips.GetToolTip(f.BtnInitParam))
-        Assert.False(f.checkboxprintparam.Enabled)
+        Assert.False(f.txtbeschreibung.Enabled)
+        Assert.True(f.TreeAuswertungen.Enabled)
     End Sub
 
     <Fact>

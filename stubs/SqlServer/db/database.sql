@@ -195,7 +195,8 @@ INSERT INTO dbo.tooltip VALUES
   ('Allgemein', 'btnAufbereitenCSV', 'Resultat als Tabelle zeigen', 1),
   ('FrmReportSelect', 'BtnInitParam', 'nicht aktiv', 0);
 
-INSERT INTO dbo.security VALUES (1, 'FrmReportSelect', 'checkboxprintparam', false, true);
+INSERT INTO dbo.security VALUES
+  (1, 'FrmReportSelect', 'checkboxprintparam', false, true), (1, 'FrmReportSelect', 'txtbeschreibung', false, true);
 
 INSERT INTO dbo.oe VALUES
   (0, NULL, '(Wurzel)', 0, ''),
