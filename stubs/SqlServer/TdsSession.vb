@@ -126,7 +126,8 @@ Public Class TdsSession
         m_packetSize = Math.Max(512, Math.Min(32767, CInt(BitConverter.ToUInt32(p, 8))))
         Dim w As New TokenWriter
         Try
-            m_pg = New NpgsqlConnection(m_pgServer & ";Username=" & user & ";Password=" & Encoding.Unicode.GetString(pw) & ";Database=" & database)
+            Dim cs As New NpgsqlConnectionStringBuilder(m_pgServer) With {.Username = user, .Password = Encoding.Unicode.GetString(pw), .Database = database}
+            m_pg = New NpgsqlConnection(cs.ConnectionString)
             m_pg.Open()
         Catch ex As Exception
             w.ErrorToken(18456, "Login failed for user '" & user & "'. " & ex.Message, "")
