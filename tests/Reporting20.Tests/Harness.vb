@@ -89,6 +89,10 @@ Public Module Harness
         Return target.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(target)
     End Function
 
+    Public Function ItemTexts(cb As ComboBox) As String()
+        Return cb.Items.Cast(Of Object)().Select(Function(o) cb.GetItemText(o)).ToArray()
+    End Function
+
     Public Function GridRows(grid As DataGridView, column As String) As String()
         Return grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(column).Value)).ToArray()
     End Function

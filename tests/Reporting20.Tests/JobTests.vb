@@ -29,7 +29,7 @@ Public Class JobTests
         Assert.False(f.cbparam1.Enabled)
         Assert.Equal("in", f.cbop1.Text)
         Assert.Equal({"Kunde", "Betrag", "Bestelldatum", "Bestellt vor", "Bezahlt", "Periode", "Abteilung", "Status"},
-                     f.cbparam2.Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray())
+                     ItemTexts(f.cbparam2))
         Assert.True(f.cbparam2.Enabled)
         Assert.False(f.cbparam3.Enabled)
         Assert.True(f.btnAufbereitenCSV.Enabled)
@@ -55,11 +55,11 @@ Public Class JobTests
         Dim f = OpenMainWindow()
         SelectReport(f, "Aufträge")
         PickItem(f.cbparam2, "Bezahlt")
-        Assert.Equal({"="}, f.cbop2.Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal({"="}, ItemTexts(f.cbop2))
         Assert.Equal("=", f.cbop2.Text)
-        Assert.Equal({"Ja", "Nein"}, f.cbvalue2.Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray())
+        Assert.Equal({"Ja", "Nein"}, ItemTexts(f.cbvalue2))
         PickItem(f.cbparam2, "Kunde")
-        Assert.Equal({"Huber & Co", "Keller GmbH", "Meier AG"}, f.cbvalue2.Items.Cast(Of Object)().Select(Function(o) f.cbvalue2.GetItemText(o)).ToArray())
+        Assert.Equal({"Huber & Co", "Keller GmbH", "Meier AG"}, ItemTexts(f.cbvalue2))
 
         PickItem(f.cbandor2, "und")
         Assert.True(f.cbparam3.Enabled)
