@@ -105,7 +105,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property ReportDefinition As New ReportDefinition
         Public ReadOnly Property DataSourceConnections As New DataSourceConnections From {New ConnectionInfo}
         Public ReadOnly Property DataSource As DataTable
-        Public ReadOnly Property FileName As String
 
         Public Sub New()
             DataDefinition = New DataDefinition(ParameterFields)
@@ -113,7 +112,6 @@ Namespace CrystalDecisions.CrystalReports.Engine
 
         Public Sub Load(ByVal filename As String)
             If Not File.Exists(filename) Then Throw New FileNotFoundException("Berichtsdatei nicht gefunden: " & filename, filename)
-            _FileName = filename
             For Each line As String In File.ReadAllLines(filename)
                 Dim parts = line.Trim().Split({" "c}, 2)
                 If parts.Length < 2 Then Continue For
