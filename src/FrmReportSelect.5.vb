@@ -258,7 +258,7 @@ Partial Public Class FrmReportSelect
                         cbValue = CtrlList(0)
 
                         cbValue.DropDownStyle = ComboBoxStyle.Simple
-                        cbValue.SelectedValue = opentreemulti.SelectedValues
+                        cbValue.Text = opentreemulti.SelectedValues
                         cbValue.DropDownStyle = ComboBoxStyle.DropDown
                     Else
                         GetControl(Me, "cbvalue" & Trim(Str(nr)), CtrlList, False)

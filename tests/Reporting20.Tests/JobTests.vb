@@ -184,15 +184,8 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub OE_dialog_returns_units_and_calendar_date_reaches_the_value_box()
+    Public Sub OE_pick_and_calendar_date_reach_the_value_box()
         StartProgram()
-        Dim singleDialog As New frmTreeselect("OESelectSingle")
-        singleDialog.Show()
-        singleDialog.TreeStruktur.SelectedNode = FindNode(singleDialog.TreeStruktur.Nodes, "Einkauf (12)")
-        singleDialog.ToolStripButton1.PerformClick()
-        Assert.Equal(DialogResult.OK, singleDialog.DialogResult)
-        Assert.Equal("12", singleDialog.SelectedValues)
-
         Dim multiDialog As New frmTreeselect("OESelectMulti")
         multiDialog.Show()
         multiDialog.TreeStruktur.SelectedNode = FindNode(multiDialog.TreeStruktur.Nodes, "Innendienst (7)")
@@ -210,5 +203,16 @@ Public Class JobTests
                      End Sub)
         CallPrivate(f.cbvalue2, "OnDropDown", EventArgs.Empty)
         Assert.Equal("05.03.2026", f.cbvalue2.Text)
+
+        PickItem(f.cbparam2, "Abteilung")
+        AnswerDialog(Sub(d)
+                         Dim tree = DirectCast(d, frmTreeselect)
+                         tree.TreeStruktur.SelectedNode = FindNode(tree.TreeStruktur.Nodes, "Einkauf (12)")
+                         tree.ToolStripButton1.PerformClick()
+                     End Sub)
+        CallPrivate(f.cbvalue2, "OnDropDown", EventArgs.Empty)
+        Assert.Equal("12", f.cbvalue2.Text)
+        f.btnAufbereitenCSV.PerformClick()
+        Assert.Equal({"1002", "1005"}, GridRows(OpenForm(Of frmAuswertung)().DataGridView1, "Auftragnr"))
     End Sub
 End Class
