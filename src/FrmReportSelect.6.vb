@@ -176,9 +176,9 @@ Partial Public Class FrmReportSelect
                     tmp = Value.Split(";")
                     OPNr = tmp(i).Split("~")(1)
 
-                    ' The and/or choice for row i is read from and/or entry i - 1. For i of 1 or
-                    ' 0, BezeichnungAndOr keeps whatever it last held.
-                    If i > 1 Then
+                    ' The and/or section has no entry for the last row, so position i reads and/or
+                    ' entry i - 1. For i of 0, BezeichnungAndOr keeps what it last held.
+                    If i > 0 Then
                         tmp = Bezeichnung.Split(";")
                         BezeichnungAndOr = tmp(i - 1).Split("~")(1)
                     End If

@@ -81,6 +81,31 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub A_loaded_parameter_set_gives_each_row_its_own_und_oder()
+        Dim f = OpenMainWindow()
+        SelectReport(f, "Aufträge")
+        For row = 2 To 7
+            PickItem(DirectCast(f.Controls.Find("cbparam" & row, True)(0), ComboBox), "Betrag")
+            f.Controls.Find("cbvalue" & row, True)(0).Text = CStr(row * 100)
+            If row < 7 Then PickItem(DirectCast(f.Controls.Find("cbandor" & row, True)(0), ComboBox), If(row = 5, "oder", "und"))
+        Next
+        AnswerDialog(Sub(d)
+                         Controls(Of TextBox)(d).Single().Text = "Sechs Zeilen"
+                         d.AcceptButton.PerformClick()
+                     End Sub)
+        f.btnSave.PerformClick()
+        Try
+            f.BtnInitParam.PerformClick()
+            f.ComboboxMAParameter.SelectedIndex = 0
+            Assert.Equal("700", f.cbvalue7.Text)
+            Assert.Equal("oder", f.cbandor5.Text)
+            Assert.Equal("und", f.cbandor6.Text)
+        Finally
+            f.btnDeleteSavedParam.PerformClick()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetControl_matches_names_by_wildcards_ignoring_case()
         Dim f As New FrmReportSelect
         Dim find = Function(key As String)
