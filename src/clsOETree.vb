@@ -33,9 +33,9 @@ Public Class clsOETree
             oDS.Tables.Add(oDT.Copy)
 
             ' GetChildRows in RecursivelyLoadTree relies on this relation, so each Parentid must
-            ' hold the id of its parent row.
+            ' hold the id of its parent row. It has no constraints: the roots' Parentid 0 has no row.
             If oDS.Relations.Contains("SelfRefenceRelation") = False Then
-                oDS.Relations.Add("SelfRefenceRelation", oDS.Tables(0).Columns("id"), oDS.Tables(0).Columns("Parentid"))
+                oDS.Relations.Add("SelfRefenceRelation", oDS.Tables(0).Columns("id"), oDS.Tables(0).Columns("Parentid"), False)
             End If
 
             oDT.Dispose()
@@ -62,7 +62,7 @@ Public Class clsOETree
             oDS.Tables.Add(oDT.Copy)
 
             If oDS.Relations.Contains("SelfRefenceRelation") = False Then
-                oDS.Relations.Add("SelfRefenceRelation", oDS.Tables(0).Columns("id"), oDS.Tables(0).Columns("Parentid"))
+                oDS.Relations.Add("SelfRefenceRelation", oDS.Tables(0).Columns("id"), oDS.Tables(0).Columns("Parentid"), False)
             End If
 
             oDT.Dispose()

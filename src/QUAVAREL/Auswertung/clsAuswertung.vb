@@ -109,11 +109,11 @@ Partial Public Class clsAuswertung
             ' add a relation between the primary key and the parentid
             oDataset.Tables.Add(oTable.Copy())
             ' RecursivelyLoadTree looks this relation up by name, so both spellings must stay
-            ' identical.
+            ' identical. It has no constraints, because no row holds the roots' Parentid 0.
             If Not oDataset.Relations.Contains("SelfRefenceRelation") Then
                 oDataset.Relations.Add("SelfRefenceRelation", _
                     oDataset.Tables(0).Columns("id"), _
-                    oDataset.Tables(0).Columns("Parentid"))
+                    oDataset.Tables(0).Columns("Parentid"), False)
             End If
             oTable.Dispose()
             oTable = Nothing

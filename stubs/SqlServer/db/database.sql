@@ -8,8 +8,7 @@ CREATE TABLE dbo.auswertung (
   auswertungnr int PRIMARY KEY, sql text NOT NULL,
   txp_auswertung boolean NOT NULL DEFAULT false, cr_report boolean NOT NULL, csv_report boolean NOT NULL);
 
--- The report tree: folders have auswertungnr 0, roots have parentid 0; the row with id 0 and no
--- parent, never shown, is the parent that the tree's relation needs for the roots.
+-- The report tree: folders have auswertungnr 0, roots have parentid 0.
 CREATE TABLE dbo.auswertung_baum (
   id int PRIMARY KEY, parentid int, bezeichnung text NOT NULL,
   auswertungnr int NOT NULL DEFAULT 0, beschreibung text NOT NULL DEFAULT '');
@@ -149,7 +148,6 @@ INSERT INTO dbo.auswertung VALUES
   (5, 'dbo.rpt_auftraege', false, false, true);
 
 INSERT INTO dbo.auswertung_baum VALUES
-  (0, NULL, '(Wurzel)', 0, ''),
   (1, 0, 'Verkauf', 0, 'Auswertungen des Verkaufs'),
   (2, 1, 'Aufträge', 1, 'Alle Aufträge mit Filter'),
   (3, 1, 'Umsatz nach Kunde', 2, 'Umsatz je Kunde als Crystal-Report'),
@@ -199,7 +197,6 @@ INSERT INTO dbo.security VALUES
   (1, 'FrmReportSelect', 'checkboxprintparam', false, true), (1, 'FrmReportSelect', 'txtbeschreibung', false, true);
 
 INSERT INTO dbo.oe VALUES
-  (0, NULL, '(Wurzel)', 0, ''),
   (1, 0, 'Geschäftsleitung', 0, 'GL'), (3, 1, 'Verkauf', 2, 'Vertrieb'), (7, 3, 'Innendienst', 2, ''),
   (12, 1, 'Einkauf', 2, 'Beschaffung');
 INSERT INTO dbo.oe_mitarbeiter VALUES (101, 3, 'Anna Meier'), (102, 12, 'Beat Keller');
