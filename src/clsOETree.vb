@@ -275,8 +275,9 @@ Public Class clsOETree
         Treesearch.Nodes.Clear()
     End Function
     ''' <summary>
-    ''' Case-insensitive substring match on Bezeichnung or ErweiterteSuche. For example, "ver"
-    ''' matches "Vertrieb". Hits are listed in row order, then the first one is selected.
+    ''' Case-insensitive substring match on Bezeichnung or ErweiterteSuche, which may be null or
+    ''' missing. For example, "ver" matches "Vertrieb". Hits are listed in row order, then the first
+    ''' one is selected.
     ''' </summary>
     Public Function SearchNode(ByRef tree As TreeView, ByVal SearchString As String) As TreeNode
 
@@ -286,7 +287,7 @@ Public Class clsOETree
         ' absent from the current tree.
         For Each orow As DataRow In treedata_for_search.Rows
             If InStr(UCase(orow("Bezeichnung")), UCase(SearchString)) > 0 _
-            Or InStr(UCase(orow("ErweiterteSuche")), UCase(SearchString)) > 0 Then
+            Or InStr(UCase(If(orow.Table.Columns.Contains("ErweiterteSuche"), orow("ErweiterteSuche").ToString, "")), UCase(SearchString)) > 0 Then
                 Dim otreenode As New TreeNode
                 otreenode = Treesearch.Nodes.Add(orow("Bezeichnung"))
                 otreenode.Tag = orow("id")

@@ -32,7 +32,7 @@ CREATE TABLE dbo.tooltip (formularname text, controlname text, tooltip text, akt
 CREATE TABLE dbo.security (mitarbeiternr int, form text, object text, enabled boolean, visible boolean);
 
 CREATE TABLE dbo.oe (id int PRIMARY KEY, parentid int, bezeichnung text NOT NULL, imageindex int NOT NULL,
-  erweitertesuche text NOT NULL DEFAULT '', gueltig_ab date NOT NULL DEFAULT '2000-01-01');
+  erweitertesuche text, gueltig_ab date NOT NULL DEFAULT '2000-01-01');
 
 CREATE TABLE dbo.oe_mitarbeiter (id int PRIMARY KEY, oe int NOT NULL, name text NOT NULL);
 
@@ -197,7 +197,7 @@ INSERT INTO dbo.security VALUES
   (1, 'FrmReportSelect', 'checkboxprintparam', false, true), (1, 'FrmReportSelect', 'txtbeschreibung', false, true);
 
 INSERT INTO dbo.oe VALUES
-  (1, 0, 'Geschäftsleitung', 0, 'GL'), (3, 1, 'Verkauf', 2, 'Vertrieb'), (7, 3, 'Innendienst', 2, ''),
+  (1, 0, 'Geschäftsleitung', 0, 'GL'), (3, 1, 'Verkauf', 2, 'Vertrieb'), (7, 3, 'Innendienst', 2, NULL),
   (12, 1, 'Einkauf', 2, 'Beschaffung');
 INSERT INTO dbo.oe_mitarbeiter VALUES (101, 3, 'Anna Meier'), (102, 12, 'Beat Keller');
 
