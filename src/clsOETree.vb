@@ -95,7 +95,7 @@ Public Class clsOETree
             mySqlDataAdapter.Fill(treedata, "Tree")
             ' Columns added by name only are String columns, so imported values are stored as
             ' text.
-            If treedata_for_search.Rows.Count < 1 Then
+            If treedata_for_search.Columns.Count < 1 Then
                 For Each ocolumn As DataColumn In treedata.Tables(0).Columns
                     If ocolumn.ColumnName = "ErweiterteSuche" Then
 
@@ -152,7 +152,7 @@ Public Class clsOETree
 
             mySqlDataAdapter.SelectCommand = mySqlCommand
             mySqlDataAdapter.Fill(treedata, "Tree")
-            If treedata_for_search.Rows.Count < 1 Then
+            If treedata_for_search.Columns.Count < 1 Then
                 For Each ocolumn As DataColumn In treedata.Tables(0).Columns
                     If ocolumn.ColumnName = "ErweiterteSuche" Then
 
