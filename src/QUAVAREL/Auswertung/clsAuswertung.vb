@@ -336,7 +336,12 @@ Partial Public Class clsAuswertung
             End If
         End With
         conn.OpenConnection()
-        Mitarbeiter_Auswerungsparameter.Insert()
+        Try
+            Mitarbeiter_Auswerungsparameter.Insert()
+        Catch
+            conn.CloseConnection(False)
+            Throw
+        End Try
         conn.CloseConnection(True)
         MitarbeiterAuswertungsparameter = Get_MAParameter(auswertungnr)
     End Function
@@ -374,7 +379,12 @@ Partial Public Class clsAuswertung
         Mitarbeiter_Auswerungsparameter.iMitarbeiter_AuswertungsparameterNr = AuswertungParameterNr
         Mitarbeiter_Auswerungsparameter.cpMainConnectionProvider = conn
         conn.OpenConnection()
-        Mitarbeiter_Auswerungsparameter.Delete()
+        Try
+            Mitarbeiter_Auswerungsparameter.Delete()
+        Catch
+            conn.CloseConnection(False)
+            Throw
+        End Try
         conn.CloseConnection(True)
         ' The list is reloaded for Auswertung.iAuswertungNr, so Get_Auswertung must have set it
         ' before this runs.

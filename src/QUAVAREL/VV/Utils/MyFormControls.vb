@@ -97,7 +97,7 @@ Public Class ControlsCollection
         For i As Integer = 1 To m_controls.Count
             ctl = CType(m_controls(i), Control)
             If UCase(ctl.Name) = UCase(ctlname) Then
-                MsgBox("found")
+                Return True
             End If
         Next
     End Function
