@@ -117,7 +117,7 @@ Public Class frmAuswertungsParameter
         Next
 
         If row("Feldbezug").ToString <> "" Then
-            If UCase(row("feldbezug").ToString.Substring(0, 3)) = "SP_" Then
+            If UCase(Strings.Left(row("feldbezug").ToString, 3)) = "SP_" Then
                 Dim dt As New DataTable
                 dt = get_rptparam_values(CType(row("Feldbezug"), String))
                 str = "cbvalue" & par
@@ -229,8 +229,10 @@ Public Class frmAuswertungsParameter
             ctrltoReset = "cboxand" & separate
         End If
         GetControl(Me, ctrltoReset, l)
+        ' Only a box that is checked clears its partner, so the partner's own handler does not
+        ' clear it back.
         For Each con As CheckBox In l
-            con.Checked = False
+            If sender.Checked Then con.Checked = False
         Next
         separate = separate + 1
         ctrltoReset = "cbparam" & separate
@@ -357,7 +359,7 @@ Public Class frmAuswertungsParameter
             Case "DATUM+1"
                 Dim d As Date = CType(wert, Date)
                 d = DateAdd(DateInterval.Day, 1, d)
-                wert = d.ToString
+                wert = d.ToString("dd.MM.yyyy")
                 Return val & " " & opr & " '" & wert & " 00:00:00'"
             Case "BOOLEAN"
                 If UCase(wert) = "TRUE" Or UCase(wert) = "JA" Then

@@ -46,7 +46,7 @@ Public Class frmReportViewer
         'param-format:
         'parameterfeld1=text & parameterfeld2=zahl & parameterfeld3=boolean
         Dim fError As Boolean
-        Dim aPara() As String
+        Dim aPara() As String = {}
         Dim i As Integer
         Dim tliCurrent As CrystalDecisions.Shared.TableLogOnInfo
 
@@ -73,19 +73,26 @@ Public Class frmReportViewer
                 aPara = param.Split("&")
             End If
         End If
-        ' param must not be blank; otherwise aPara is never assigned and UBound throws.
+        ' A blank param sets no parameter.
         For i = 0 To UBound(aPara)
-            ' Names and values are used untrimmed, so "a=1 & b=2" yields the name " b" and the
-            ' value "1 ". In "a=b=c" the value is "b".
+            ' Names and values are trimmed, so "a=1 & b=2" yields the name "b" and the value "1".
+            ' In "a=b=c" the value is "b".
             Dim aP() As String = aPara(i).Split("=")
-            ' Split always returns at least one element, so a pair without "=" throws at aP(1).
-            If aP.Length > 0 Then
+            ' A pair without "=", such as the empty one after a trailing "&", is skipped.
+            If aP.Length > 1 Then
                 ' Every name must exist as a parameter field in the report.
-                crParameterFieldDefinition = crParameterFieldDefinitions.Item(aP(0))
+                crParameterFieldDefinition = crParameterFieldDefinitions.Item(Trim(aP(0)))
                 crParameterValues = crParameterFieldDefinition.CurrentValues
                 crParameterDiscreteValue = New CrystalDecisions.Shared.ParameterDiscreteValue
-                ' The value is always passed as text, whatever the parameter type.
-                crParameterDiscreteValue.Value = aP(1)
+                ' The value takes the parameter's type: a number, a yes/no value, or text.
+                Select Case crParameterFieldDefinition.ParameterValueKind
+                    Case CrystalDecisions.Shared.ParameterValueKind.NumberParameter, CrystalDecisions.Shared.ParameterValueKind.CurrencyParameter
+                        crParameterDiscreteValue.Value = CDbl(Trim(aP(1)))
+                    Case CrystalDecisions.Shared.ParameterValueKind.BooleanParameter
+                        crParameterDiscreteValue.Value = CBool(Trim(aP(1)))
+                    Case Else
+                        crParameterDiscreteValue.Value = Trim(aP(1))
+                End Select
                 crParameterValues.Add(crParameterDiscreteValue)
                 crParameterFieldDefinition.ApplyCurrentValues(crParameterValues)
             End If
@@ -135,6 +142,11 @@ Public Class frmReportViewer
         ' fError is never set, so this always returns False. Failures arrive as exceptions.
         Return fError
     End Function
+    Private Sub frmReportViewer_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ' Closing the report releases what the engine holds for it and its subreports.
+        CType(CrystalReportViewer1.ReportSource, ReportDocument)?.Close()
+    End Sub
+
     ''' <summary>
     ''' Every toolbar button closes the window.
     ''' </summary>

@@ -44,7 +44,7 @@ Public Class frmTreeselect
         Select Case Paramtype
             Case "OESelectSingle", "OESelectMulti"
                 Dim [Cdate] As Date
-                [Cdate] = CDate("31.12.2099")
+                [Cdate] = New Date(2099, 12, 31)
                 oetree.Load_Treeview(TreeStruktur, [Cdate])
             Case Else
                 oetree.Load_Treeview(TreeStruktur, Paramtype)
@@ -124,10 +124,10 @@ Public Class frmTreeselect
                 If _ShftKey Then ClearChecksRecursive(Me.TreeStruktur.Nodes)
                 Dim startNode As TreeNode = New TreeNode()
                 Dim endNode As TreeNode = New TreeNode()
-                ' The range only covers children of the selected node's parent. If the anchor sits
-                ' on another level, it runs from the first sibling to the clicked node.
+                ' The range only covers children of the selected node's parent, or the roots. If the
+                ' anchor sits on another level, it runs from the first sibling to the clicked node.
                 If _prevNode.Level <> TreeStruktur.SelectedNode.Level Then
-                    startNode = TreeStruktur.SelectedNode.Parent.Nodes(0)
+                    startNode = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes)(0)
                     endNode = e.Node
                 Else
                     startNode = If(_prevNode.Index < TreeStruktur.SelectedNode.Index, _prevNode, TreeStruktur.SelectedNode)
@@ -136,7 +136,7 @@ Public Class frmTreeselect
 
                 Dim x As Integer = startNode.Index
                 While x <= endNode.Index
-                    Dim currNode As TreeNode = TreeStruktur.SelectedNode.Parent.Nodes.Item(x)
+                    Dim currNode As TreeNode = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes).Item(x)
                     currNode.Checked = True
                     x = Math.Max(x + 1, x - 1)
                 End While
@@ -278,7 +278,7 @@ Public Class frmTreeselect
     End Sub
     ''' <summary>
     ''' This appends the tags of checked nodes in the subtree, and for each checked node also the
-    ''' tags of all its descendants.
+    ''' tags of all its descendants, once each.
     ''' </summary>
     Public Function Get_Checked_Nodes(ByVal Nodes As TreeNodeCollection) As Object
         For Each node As TreeNode In Nodes
@@ -287,8 +287,9 @@ Public Class frmTreeselect
                 If node.Nodes.Count > 0 Then
                     Get_Sub_Nodes(node.Nodes)
                 End If
+            Else
+                Get_Checked_Nodes(node.Nodes)
             End If
-            Get_Checked_Nodes(node.Nodes)
         Next
     End Function
     Public Function Get_Sub_Nodes(ByVal Nodes As TreeNodeCollection) As Object
@@ -297,7 +298,6 @@ Public Class frmTreeselect
             If node.Nodes.Count > 0 Then
                 Get_Sub_Nodes(node.Nodes)
             End If
-            Get_Sub_Nodes(node.Nodes)
         Next
     End Function
     ''' <summary>

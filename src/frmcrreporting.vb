@@ -84,9 +84,10 @@ Public Class frmcrreporting
                     ' An empty CurrentUser adds no user-ID entry.
                     If CurrentUser <> "" Then param &= "|Benutzer-ID = " & CurrentUser.ToString
                     Try
-                        ' Crystal formula text must be a quoted string literal. A report without
-                        ' Param1 throws on lookup, and the field is then left unchanged.
-                        formulaFields("Param1").Text = "'" & param & "'"
+                        ' Crystal formula text must be a quoted string literal, so each quote in it
+                        ' becomes Chr(39). A report without Param1 throws on lookup, and the field is
+                        ' then left unchanged.
+                        formulaFields("Param1").Text = "'" & Replace(param, "'", "' & Chr(39) & '") & "'"
                     Catch ex As Exception
                         'Nix machen
                     End Try
@@ -94,13 +95,13 @@ Public Class frmcrreporting
                 End If
 
                 Try
-                    formulaFields("Titel1").Text = "'" & auswertung.TitelZeile1 & "'"
+                    formulaFields("Titel1").Text = "'" & Replace(auswertung.TitelZeile1, "'", "' & Chr(39) & '") & "'"
                 Catch ex As Exception
                     'Nix machen
                 End Try
 
                 Try
-                    formulaFields("Titel2").Text = "'" & auswertung.TitelZeile2 & "'"
+                    formulaFields("Titel2").Text = "'" & Replace(auswertung.TitelZeile2, "'", "' & Chr(39) & '") & "'"
                 Catch ex As Exception
                     'Nix machen
                 End Try
@@ -185,6 +186,11 @@ Public Class frmcrreporting
                 End If
             Next
         Next
+    End Sub
+
+    Private Sub frmcrreporting_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+        ' Closing the report releases what the engine holds for it.
+        CType(CrystalReportViewer1.ReportSource, ReportDocument)?.Close()
     End Sub
 
     Private Sub BeendenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BeendenToolStripMenuItem.Click

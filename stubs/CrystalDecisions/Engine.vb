@@ -1,6 +1,7 @@
 ' Stand-in for Crystal Reports (CrystalDecisions.CrystalReports.Engine). A report file here is plain
-' text, one definition a line: "Formula <name>", "Parameter <name>" or "Subreport <name>". No layout
-' is rendered: the document keeps its data, formula texts, parameters and connections.
+' text, one definition a line: "Formula <name>", "Parameter <name> [Number|Currency|Boolean|Date]"
+' (without a kind it takes text) or "Subreport <name>". No layout is rendered: the document keeps
+' its data, formula texts, parameters and connections.
 Imports System.IO
 Imports CrystalDecisions.Shared
 
@@ -33,6 +34,12 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property CurrentValues As ParameterValues
             Get
                 Return m_field.CurrentValues
+            End Get
+        End Property
+
+        Public ReadOnly Property ParameterValueKind As ParameterValueKind
+            Get
+                Return m_field.ParameterValueKind
             End Get
         End Property
 
@@ -105,6 +112,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public ReadOnly Property ReportDefinition As New ReportDefinition
         Public ReadOnly Property DataSourceConnections As New DataSourceConnections From {New ConnectionInfo}
         Public ReadOnly Property DataSource As DataTable
+        Public ReadOnly Property IsLoaded As Boolean
 
         Public Sub New()
             DataDefinition = New DataDefinition(ParameterFields)
@@ -119,11 +127,24 @@ Namespace CrystalDecisions.CrystalReports.Engine
                     Case "Formula"
                         DataDefinition.FormulaFields.Add(New FormulaFieldDefinition With {.Name = parts(1)})
                     Case "Parameter"
-                        ParameterFields.Add(New ParameterField With {.Name = parts(1)})
+                        Dim p = parts(1).Split(" "c)
+                        Dim field As New ParameterField With {.Name = p(0)}
+                        If p.Length > 1 Then field.ParameterValueKind = CType([Enum].Parse(GetType(ParameterValueKind), p(1) & "Parameter"), ParameterValueKind)
+                        ParameterFields.Add(field)
                     Case "Subreport"
                         ReportDefinition.Sections(0).ReportObjects.Add(New SubreportObject(parts(1), New ReportDocument))
                 End Select
             Next
+            _IsLoaded = True
+        End Sub
+
+        ''' <summary>Releases what Load and SetDataSource gave the document.</summary>
+        Public Sub Close()
+            DataDefinition.FormulaFields.Clear()
+            ParameterFields.Clear()
+            ReportDefinition.Sections(0).ReportObjects.Clear()
+            _DataSource = Nothing
+            _IsLoaded = False
         End Sub
 
         Public Sub SetDataSource(ByVal data As DataTable)

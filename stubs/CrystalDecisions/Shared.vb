@@ -7,6 +7,14 @@ Namespace CrystalDecisions.Shared
         SubreportObject
     End Enum
 
+    Public Enum ParameterValueKind
+        NumberParameter
+        CurrencyParameter
+        BooleanParameter
+        DateParameter
+        StringParameter
+    End Enum
+
     Public Class ParameterDiscreteValue
         Public Property Value As Object
     End Class
@@ -17,6 +25,7 @@ Namespace CrystalDecisions.Shared
 
     Public Class ParameterField
         Public Property Name As String
+        Public Property ParameterValueKind As ParameterValueKind = ParameterValueKind.StringParameter
         Public Property CurrentValues As New ParameterValues
     End Class
 

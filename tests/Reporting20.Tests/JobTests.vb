@@ -188,10 +188,10 @@ Public Class JobTests
         StartProgram()
         Dim multiDialog As New frmTreeselect("OESelectMulti")
         multiDialog.Show()
-        multiDialog.TreeStruktur.SelectedNode = FindNode(multiDialog.TreeStruktur.Nodes, "Innendienst (7)")
+        multiDialog.TreeStruktur.SelectedNode = FindNode(multiDialog.TreeStruktur.Nodes, "Verkauf (3)")
         FindNode(multiDialog.TreeStruktur.Nodes, "Einkauf (12)").Checked = True
         multiDialog.ToolStripButton1.PerformClick()
-        Assert.Equal("07,12", multiDialog.SelectedValues)
+        Assert.Equal("03,07,08,12", multiDialog.SelectedValues)
 
         Dim f = OpenMainWindow()
         SelectReport(f, "Aufträge")

@@ -198,7 +198,7 @@ INSERT INTO dbo.security VALUES
 
 INSERT INTO dbo.oe VALUES
   (1, 0, 'Geschäftsleitung', 0, 'GL'), (3, 1, 'Verkauf', 2, 'Vertrieb'), (7, 3, 'Innendienst', 2, NULL),
-  (12, 1, 'Einkauf', 2, 'Beschaffung');
+  (8, 7, 'Kundendienst', 2, ''), (12, 1, 'Einkauf', 2, 'Beschaffung');
 INSERT INTO dbo.oe_mitarbeiter VALUES (101, 3, 'Anna Meier'), (102, 12, 'Beat Keller');
 
 INSERT INTO dbo.kunde VALUES (1, 'Meier AG'), (2, 'Keller GmbH'), (3, 'Huber & Co');
