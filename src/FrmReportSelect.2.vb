@@ -157,8 +157,8 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
                 selectPoint.Y = .Y
                 selectPoint.X = .X
                 ' The node under the pointer is selected on any mouse button. A click on empty
-                ' space sets SelectedNode to Nothing.
-                TreeAuswertungen.SelectedNode = TreeAuswertungen.GetNodeAt(selectPoint)
+                ' space keeps the selection.
+                If TreeAuswertungen.GetNodeAt(selectPoint) IsNot Nothing Then TreeAuswertungen.SelectedNode = TreeAuswertungen.GetNodeAt(selectPoint)
 
             End With
 
@@ -196,6 +196,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
                 btnAufbereitenCSV.Enabled = False
                 grpcr.Enabled = False
                 grpdb.Enabled = False
+                On_Load = False
                 Exit Sub
             End If
 

@@ -238,12 +238,11 @@ Partial Public Class FrmReportSelect
             GetControl(Me, "cbvalue" & count.ToString, CtrlList, False)
             For Each ctlcombo1 As ComboBox In CtrlList
 
-                ' The default is set as text before the value list is filled. Editable alone
-                ' decides whether the value can be changed.
-                ctlcombo1.Text = Set_DefaultValue(CStr(dr.Item("Defaultvalue")))
+                ' The default is set as text after the value list is filled, so binding the list
+                ' does not replace it. Editable alone decides whether the value can be changed.
                 If dr.Item("Editable") = False Then ctlcombo1.Enabled = False Else ctlcombo1.Enabled = True
                 If dr.Item("Feldbezug").ToString <> "" Then 'Abfüllen der Comboboxen
-                    If UCase(dr.Item("feldbezug").ToString.Substring(0, 3)) = "SP_" Then  'Ausführung der Store Prozedur
+                    If UCase(Strings.Left(dr.Item("feldbezug").ToString, 3)) = "SP_" Then  'Ausführung der Store Prozedur
                         Dim tblGlobal As New DataTable
                         tblGlobal = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))
                         ctlcombo1.DataSource = Nothing
@@ -263,6 +262,7 @@ Partial Public Class FrmReportSelect
                         Next
                     End If
                 End If
+                ctlcombo1.Text = Set_DefaultValue(CStr(dr.Item("Defaultvalue")))
 
             Next
         Next dr
@@ -304,8 +304,7 @@ Partial Public Class FrmReportSelect
             ctlcombo.SelectedIndex = 0
         Next
         If dr.Item("Feldbezug").ToString <> "" Then 'Abfüllen der Comboboxen
-            ' A non-empty Feldbezug shorter than three characters makes Substring throw here.
-            If UCase(dr.Item("feldbezug").ToString.Substring(0, 3)) = "SP_" Then  'Ausführung der Store Prozedur
+            If UCase(Strings.Left(dr.Item("feldbezug").ToString, 3)) = "SP_" Then  'Ausführung der Store Prozedur
                 Dim tblGlobal As DataTable
                 tblGlobal = New DataTable()
                 tblGlobal = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))

@@ -54,7 +54,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam2.Text & " " & cbop2.Text & " " & cbvalue2.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(2, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(2, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(2, FullParam)
@@ -79,7 +79,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam3.Text & " " & cbop3.Text & " " & cbvalue3.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(3, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(3, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(3, FullParam)
@@ -103,7 +103,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam4.Text & " " & cbop4.Text & " " & cbvalue4.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(4, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(4, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(4, FullParam)
@@ -127,7 +127,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam5.Text & " " & cbop5.Text & " " & cbvalue5.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(5, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(5, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(5, FullParam)
@@ -151,7 +151,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam6.Text & " " & cbop6.Text & " " & cbvalue6.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(6, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(6, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(6, FullParam)
@@ -175,7 +175,7 @@ Partial Public Class FrmReportSelect
                     auswertungen.ParamCollection.Add(cbparam7.Text & " " & cbop7.Text & " " & cbvalue7.Text)
 
                     FullParam = cbparam1.Text & " " & cbop1.Text & " " & cbvalue1.Text
-                    SQLWhere = SQLWhere & get_where(7, False, "", "", "", "")
+                    SQLWhere = SQLWhere & If(SQLWhere <> "", " and ", "") & get_where(7, False, "", "", "", "")
                 End If
             Else
                 Set_Fixparameter(7, FullParam)

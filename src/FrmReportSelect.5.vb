@@ -54,9 +54,11 @@ Partial Public Class FrmReportSelect
 
         Select Case UCase(paramtyp)
             Case "VARCHAR", "STRING", "CHAR"
-                Return dbfeld & " " & Op & " '" & Value2 & "'"
+                Return dbfeld & " " & Op & " '" & Replace(Value2, "'", "''") & "'"
             Case "INTEGER", "INT"
-                Return dbfeld & " " & Op & " " & Value2 & ""
+                Dim n As Long
+                If Long.TryParse(Value2, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, n) Then Return dbfeld & " " & Op & " " & n.ToString(Globalization.CultureInfo.InvariantCulture)
+                Return dbfeld & " " & Op & " '" & Replace(Value2, "'", "''") & "'"
             Case "DATEPART"
                 Select Case LCase(Value2)
 
@@ -80,9 +82,10 @@ Partial Public Class FrmReportSelect
                 End Select
 
             Case "DATUM"
+                Value2 = Replace(Value2, "'", "''")
                 Select Case Op
                     Case "="
-                        Return dbfeld & " >  convert(datetime,'" & Value2 & " 00:00:00',104) and " & dbfeld & " <  convert(datetime,'" & Value2 & " 23:59:59',104)"
+                        Return dbfeld & " >= convert(datetime,'" & Value2 & " 00:00:00',104) and " & dbfeld & " <= convert(datetime,'" & Value2 & " 23:59:59',104)"
                     Case "<>"
                         Return "(" & dbfeld & " <  convert(datetime,'" & Value2 & " 00:00:00',104) or " & dbfeld & " >  convert(datetime,'" & Value2 & " 23:59:59',104))"
                     Case ">="
@@ -245,6 +248,7 @@ Partial Public Class FrmReportSelect
                     cbValue.DropDownStyle = ComboBoxStyle.DropDown
 
                 End If
+                newdate.Dispose()
             End If
             If dr("Feldbezug") = "OESelectSingle" Or dr("Feldbezug") = "OESelectMulti" Or dr("Feldbezug") = "OEMa" Then
                 Dim p As Point = cbValue.PointToClient(Cursor.Position)
@@ -270,8 +274,8 @@ Partial Public Class FrmReportSelect
                         cbValue.Text = opentreemulti.SelectedValues
                         cbValue.DropDownStyle = ComboBoxStyle.DropDown
                     End If
-                    opentreemulti.Dispose()
                 End If
+                opentreemulti.Dispose()
             End If
 
         Catch ex As Exception

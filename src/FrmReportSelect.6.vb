@@ -275,9 +275,9 @@ Partial Public Class FrmReportSelect
 
     Private Sub btnDeleteSavedParam_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDeleteSavedParam.Click
 
-        ' On_Load is set to True again only when rows remain after the delete.
-        On_Load = True
+        ' On_Load is True only while the list is rebound after the delete.
         If ComboboxMAParameter.SelectedIndex = -1 Then Exit Sub
+        On_Load = True
 
         auswertungen.Delete_Parameter(CInt(ComboboxMAParameter.SelectedValue))
 
@@ -300,11 +300,11 @@ Partial Public Class FrmReportSelect
             Catch ex As Exception
             End Try
 
-            On_Load = False
         Else
 
             ComboboxMAParameter.Visible = False
         End If
+        On_Load = False
 
     End Sub
 
@@ -321,6 +321,7 @@ Partial Public Class FrmReportSelect
         Dim f As New frmReportDescription
         f.txtbeschreibung.Text = txtbeschreibung.Text
         f.ShowDialog()
+        f.Dispose()
 
     End Sub
 
@@ -399,12 +400,12 @@ Partial Public Class FrmReportSelect
         Dim dtDateDouble As Date
 
         Select Case UCase(inputvalue)
-            ' DayOfWeek counts Sunday as 0. On a Wednesday (3) the delta is -3, giving Sunday, and
-            ' +1 gives Monday. On a Sunday the result is the next day.
+            ' Weekday with Monday first counts Sunday as 7. On a Wednesday (3) the delta is -3,
+            ' giving Sunday, and +1 gives Monday. On a Sunday it gives the Monday six days before.
             Case "@FIRSTOFACTWEEK"
                 'Algorithm to Get the first of Act Week Date
                 'Get the first of the act week
-                nDelta = -1 * Now.DayOfWeek
+                nDelta = -1 * Weekday(Now, FirstDayOfWeek.Monday)
                 'now add the delta to it, so you'll get back to Sunday
                 dtDate = Now.AddDays(nDelta)
                 ' The round trip through ToShortDateString drops the time of day.
@@ -416,7 +417,7 @@ Partial Public Class FrmReportSelect
             Case "@LASTOFACTWEEK"
                 'Algorithm to Get the last of Act Week Date
 
-                nDelta = -1 * Now.DayOfWeek + 6
+                nDelta = -1 * Weekday(Now, FirstDayOfWeek.Monday) + 6
                 dtDate = Now.AddDays(nDelta)
                 dtDateDouble = dtDate.ToShortDateString
                 dtDateDouble = dtDateDouble.AddDays(1)
@@ -458,7 +459,7 @@ Partial Public Class FrmReportSelect
 
                 y = Now.AddDays(-7)
 
-                nDelta = -1 * y.DayOfWeek
+                nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday)
                 'now add the delta to it, so you'll get back to Sunday
                 dtDate = y.AddDays(nDelta)
                 dtDateDouble = dtDate.ToShortDateString
@@ -470,7 +471,7 @@ Partial Public Class FrmReportSelect
                 'Algorithm to Get the last of Last Week Date
 
                 y = Now.AddDays(-7)
-                nDelta = -1 * y.DayOfWeek + 6
+                nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday) + 6
                 dtDate = y.AddDays(nDelta)
                 dtDateDouble = dtDate.ToShortDateString
                 dtDateDouble = dtDateDouble.AddDays(1)
@@ -591,9 +592,9 @@ Partial Public Class FrmReportSelect
         auswertungen.Init_Search()
 
         Try
-            TreeAuswertungen.SelectedNode = auswertungen.SearchNode(TreeAuswertungen, ToolStriptxtSuche.Text)
-            ' If SearchNode returns Nothing, EnsureVisible throws and the catch leaves the tree as
-            ' it is.
+            ' Without a hit, SearchNode returns Nothing and the selection stays as it is.
+            Dim node As TreeNode = auswertungen.SearchNode(TreeAuswertungen, ToolStriptxtSuche.Text)
+            If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
             TreeAuswertungen.SelectedNode.EnsureVisible()
         Catch
         End Try
@@ -601,7 +602,8 @@ Partial Public Class FrmReportSelect
     End Sub
 
     Private Sub TSBtnNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnNext.Click
-        TreeAuswertungen.SelectedNode = auswertungen.FindNextNode(TreeAuswertungen)
+        Dim node As TreeNode = auswertungen.FindNextNode(TreeAuswertungen)
+        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
     End Sub
     Private Sub ToolStriptxtSuche_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ToolStriptxtSuche.KeyDown
 
@@ -612,15 +614,18 @@ Partial Public Class FrmReportSelect
     End Sub
 
     Private Sub TSBtnPrevious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnPrevious.Click
-        TreeAuswertungen.SelectedNode = auswertungen.FindPrevNode(TreeAuswertungen)
+        Dim node As TreeNode = auswertungen.FindPrevNode(TreeAuswertungen)
+        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
     End Sub
 
     Private Sub TSBtnFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnFirst.Click
-        TreeAuswertungen.SelectedNode = auswertungen.FindFirst(TreeAuswertungen)
+        Dim node As TreeNode = auswertungen.FindFirst(TreeAuswertungen)
+        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
     End Sub
 
     Private Sub TSBtnLast_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnLast.Click
-        TreeAuswertungen.SelectedNode = auswertungen.FindLastNode(TreeAuswertungen)
+        Dim node As TreeNode = auswertungen.FindLastNode(TreeAuswertungen)
+        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
     End Sub
 
     Private Sub TSBtnFilterAufheben_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnFilterAufheben.Click

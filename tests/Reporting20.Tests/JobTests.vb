@@ -59,7 +59,7 @@ Public Class JobTests
         Assert.Equal("=", f.cbop2.Text)
         Assert.Equal({"Ja", "Nein"}, ItemTexts(f.cbvalue2))
         PickItem(f.cbparam2, "Kunde")
-        Assert.Equal({"Huber & Co", "Keller GmbH", "Meier AG"}, ItemTexts(f.cbvalue2))
+        Assert.Equal({"D'Amico SA", "Huber & Co", "Keller GmbH", "Meier AG"}, ItemTexts(f.cbvalue2))
 
         PickItem(f.cbandor2, "und")
         Assert.True(f.cbparam3.Enabled)
@@ -69,12 +69,17 @@ Public Class JobTests
         f.BtnInitParam.PerformClick()
         Assert.True(f.cbparam2.Enabled)
         Assert.False(f.cbparam3.Enabled)
+
+        SelectReport(f, "Aufträge 2025")
+        PickItem(f.cbparam2, "Bezahlt")
+        Assert.Equal({"Ja"}, ItemTexts(f.cbvalue2))
     End Sub
 
     <Fact>
     Public Sub Tabelle_returns_exactly_the_rows_that_match_the_parameters()
         Dim f = OpenMainWindow()
         SelectReport(f, "Aufträge")
+        CallPrivate(f.TreeAuswertungen, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 5, f.TreeAuswertungen.Height - 2, 0))
         f.cbvalue1.Text = "03,12"
         PickItem(f.cbparam2, "Bezahlt")
         PickItem(f.cbvalue2, "Ja")
@@ -85,6 +90,15 @@ Public Class JobTests
         Dim result = OpenForm(Of frmAuswertung)()
         Assert.Equal("Aufträge", result.Text)
         Assert.Equal({"1001"}, GridRows(result.DataGridView1, "Auftragnr"))
+        f.cbandor2.Text = ""
+        f.btnAufbereitenCSV.PerformClick()
+        Assert.Equal({"1001"}, GridRows(OpenForm(Of frmAuswertung)().DataGridView1, "Auftragnr"))
+
+        f.BtnInitParam.PerformClick()
+        PickItem(f.cbparam2, "Bestelldatum")
+        f.cbvalue2.Text = "01.01." & (Now.Year - 2)
+        f.btnAufbereitenCSV.PerformClick()
+        Assert.Equal({"1005"}, GridRows(OpenForm(Of frmAuswertung)().DataGridView1, "Auftragnr"))
     End Sub
 
     <Fact>
@@ -103,6 +117,15 @@ Public Class JobTests
         Dim report = DirectCast(viewer.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
         Dim subreport = DirectCast(report.ReportDefinition.Sections(0).ReportObjects(0), CrystalDecisions.CrystalReports.Engine.SubreportObject)
         Assert.Equal(LoginInfo.Db, DirectCast(subreport.OpenSubreport("Details").DataSourceConnections(0), CrystalDecisions.Shared.ConnectionInfo).DatabaseName)
+        OpenForm(Of frmcrreporting)().Close()
+        Assert.False(report.IsLoaded)
+
+        f.cbvalue2.Text = "D'Amico SA"
+        f.txtTitel1.Text = "Umsatz D'Amico"
+        f.BtnAufbereitenCR.PerformClick()
+        viewer = OpenForm(Of frmcrreporting)().CrystalReportViewer1
+        Assert.Equal({"Titel1: 'Umsatz D' & Chr(39) & 'Amico'", "Titel2: 'Meier'", "Param1: 'Zeitraum = Aktuelles Jahr|Kunde = D' & Chr(39) & 'Amico SA'"}, viewer.Formulas.Lines)
+        Assert.Equal({"D'Amico SA"}, GridRows(viewer.Rows, "Kunde"))
     End Sub
 
     <Fact>
@@ -159,6 +182,8 @@ Public Class JobTests
 
         f.btnDeleteSavedParam.PerformClick()
         Assert.False(f.ComboboxMAParameter.Visible)
+        PickItem(f.cbparam2, "Bezahlt")
+        Assert.Equal({"Ja"}, ItemTexts(f.cbvalue2))
     End Sub
 
     <Fact>
@@ -180,7 +205,7 @@ Public Class JobTests
         f.TSBtnFilterAufheben.PerformClick()
         Assert.Equal("", f.ToolStriptxtSuche.Text)
         f.TSBtnNext.PerformClick()
-        Assert.Null(f.TreeAuswertungen.SelectedNode)
+        Assert.Equal("Aufträge 2025", f.TreeAuswertungen.SelectedNode.Text)
     End Sub
 
     <Fact>

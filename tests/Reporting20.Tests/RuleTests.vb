@@ -19,7 +19,7 @@ Public Class RuleTests
         Dim today = Date.Today
         Dim monday = Day(f, "@FIRSTOFACTWEEK")
         Assert.Equal(DayOfWeek.Monday, monday.DayOfWeek)
-        Assert.InRange((today - monday).Days, -1, 6)
+        Assert.InRange((today - monday).Days, 0, 6)
         Assert.Equal(monday.AddDays(6), Day(f, "@LASTOFACTWEEK"))
         Assert.Equal(monday.AddDays(-7), Day(f, "@FIRSTOFLASTWEEK"))
         Assert.Equal(monday.AddDays(-1), Day(f, "@LASTOFLASTWEEK"))
@@ -49,7 +49,7 @@ Public Class RuleTests
         Assert.Equal("betrag > 100", where("betrag", ">", "100", "INT"))
         Assert.Equal("datum between dbo.get_dateperiode('LastWeek',1) and dbo.get_dateperiode('LastWeek',0)", where("datum", "=", "Letzte Woche", "DATEPART"))
         Assert.Equal("datum between dbo.get_dateperiode('ActQuarter',1) and dbo.get_dateperiode('ActQuarter',0)", where("datum", "=", "Aktuelles Quartal", "DATEPART"))
-        Assert.Equal("datum >  convert(datetime,'05.03.2026 00:00:00',104) and datum <  convert(datetime,'05.03.2026 23:59:59',104)", where("datum", "=", "05.03.2026", "DATUM"))
+        Assert.Equal("datum >= convert(datetime,'05.03.2026 00:00:00',104) and datum <= convert(datetime,'05.03.2026 23:59:59',104)", where("datum", "=", "05.03.2026", "DATUM"))
         Assert.Equal("(datum <  convert(datetime,'05.03.2026 00:00:00',104) or datum >  convert(datetime,'05.03.2026 23:59:59',104))", where("datum", "<>", "05.03.2026", "Datum"))
         Assert.Equal("datum >= convert(datetime,'05.03.2026 00:00:00',104)", where("datum", ">=", "05.03.2026", "DATUM"))
         Assert.Equal("datum > convert(datetime,'05.03.2026 23:59:59',104)", where("datum", ">", "05.03.2026", "DATUM"))

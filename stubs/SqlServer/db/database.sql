@@ -174,7 +174,8 @@ INSERT INTO dbo.auswertungparameter VALUES
   (3, 1, 'Mitarbeiter', false, '', '', true, '=;<>', 'OEMa', 'VARCHAR', 'mitarbeiter', ''),
   (3, 2, 'Stunden', false, '', '', true, '>;<;=', '', 'INT', 'stunden', ''),
   (4, 1, 'Ab', true, '>=', '@FIRSTOFLASTYEAR', false, '>=', '', 'Datum', 'datum', '@von'),
-  (4, 2, 'Kunde', false, '', '', true, '=', '', 'VARCHAR', 'kunde', '');
+  (4, 2, 'Kunde', false, '', '', true, '=', '', 'VARCHAR', 'kunde', ''),
+  (4, 3, 'Bezahlt', false, '', '', true, '=', 'Ja', 'BOOLEAN', 'bezahlt', '');
 
 -- A saved parameter set: sections and/or|parameter|operator|value, each "row~text;" in the
 -- order in which the window holds its boxes.
@@ -201,7 +202,7 @@ INSERT INTO dbo.oe VALUES
   (8, 7, 'Kundendienst', 2, ''), (12, 1, 'Einkauf', 2, 'Beschaffung');
 INSERT INTO dbo.oe_mitarbeiter VALUES (101, 3, 'Anna Meier'), (102, 12, 'Beat Keller');
 
-INSERT INTO dbo.kunde VALUES (1, 'Meier AG'), (2, 'Keller GmbH'), (3, 'Huber & Co');
+INSERT INTO dbo.kunde VALUES (1, 'Meier AG'), (2, 'Keller GmbH'), (3, 'Huber & Co'), (4, 'D''Amico SA');
 
 -- Dates relative to today, so that the period filters always find rows.
 INSERT INTO dbo.auftrag VALUES
@@ -209,4 +210,5 @@ INSERT INTO dbo.auftrag VALUES
   (1002, 2, 'Keller GmbH', 12, date_trunc('month', localtimestamp) + interval '14 hours', 450.50, 0, 'offen'),
   (1003, 1, 'Meier AG', 7, date_trunc('year', localtimestamp) - interval '6 months', 80.00, 1, 'erledigt'),
   (1004, 3, 'Huber & Co', 3, date_trunc('week', localtimestamp) - interval '5 days', 3000.00, 0, 'offen'),
-  (1005, 2, 'Keller GmbH', 12, date_trunc('year', localtimestamp) - interval '2 years', 99.90, 1, 'erledigt');
+  (1005, 2, 'Keller GmbH', 12, date_trunc('year', localtimestamp) - interval '2 years', 99.90, 1, 'erledigt'),
+  (1006, 4, 'D''Amico SA', 3, date_trunc('year', localtimestamp) + interval '40 days', 640.00, 0, 'offen');
