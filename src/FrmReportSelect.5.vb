@@ -56,8 +56,8 @@ Partial Public Class FrmReportSelect
             Case "VARCHAR", "STRING", "CHAR"
                 Return dbfeld & " " & Op & " '" & Replace(Value2, "'", "''") & "'"
             Case "INTEGER", "INT"
-                Dim n As Long
-                If Long.TryParse(Value2, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, n) Then Return dbfeld & " " & Op & " " & n.ToString(Globalization.CultureInfo.InvariantCulture)
+                Dim n As Decimal
+                If Decimal.TryParse(Value2, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, n) Then Return dbfeld & " " & Op & " " & n.ToString(Globalization.CultureInfo.InvariantCulture)
                 Return dbfeld & " " & Op & " '" & Replace(Value2, "'", "''") & "'"
             Case "DATEPART"
                 Select Case LCase(Value2)
