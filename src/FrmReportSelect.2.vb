@@ -158,7 +158,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
                 selectPoint.X = .X
                 ' The node under the pointer is selected on any mouse button. A click on empty
                 ' space keeps the selection.
-                If TreeAuswertungen.GetNodeAt(selectPoint) IsNot Nothing Then TreeAuswertungen.SelectedNode = TreeAuswertungen.GetNodeAt(selectPoint)
+                Select_Node(TreeAuswertungen.GetNodeAt(selectPoint))
 
             End With
 

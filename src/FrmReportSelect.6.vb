@@ -593,8 +593,7 @@ Partial Public Class FrmReportSelect
 
         Try
             ' Without a hit, SearchNode returns Nothing and the selection stays as it is.
-            Dim node As TreeNode = auswertungen.SearchNode(TreeAuswertungen, ToolStriptxtSuche.Text)
-            If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
+            Select_Node(auswertungen.SearchNode(TreeAuswertungen, ToolStriptxtSuche.Text))
             TreeAuswertungen.SelectedNode.EnsureVisible()
         Catch
         End Try
@@ -602,8 +601,7 @@ Partial Public Class FrmReportSelect
     End Sub
 
     Private Sub TSBtnNext_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnNext.Click
-        Dim node As TreeNode = auswertungen.FindNextNode(TreeAuswertungen)
-        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
+        Select_Node(auswertungen.FindNextNode(TreeAuswertungen))
     End Sub
     Private Sub ToolStriptxtSuche_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles ToolStriptxtSuche.KeyDown
 
@@ -614,17 +612,22 @@ Partial Public Class FrmReportSelect
     End Sub
 
     Private Sub TSBtnPrevious_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnPrevious.Click
-        Dim node As TreeNode = auswertungen.FindPrevNode(TreeAuswertungen)
-        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
+        Select_Node(auswertungen.FindPrevNode(TreeAuswertungen))
     End Sub
 
     Private Sub TSBtnFirst_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnFirst.Click
-        Dim node As TreeNode = auswertungen.FindFirst(TreeAuswertungen)
-        If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
+        Select_Node(auswertungen.FindFirst(TreeAuswertungen))
     End Sub
 
     Private Sub TSBtnLast_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSBtnLast.Click
-        Dim node As TreeNode = auswertungen.FindLastNode(TreeAuswertungen)
+        Select_Node(auswertungen.FindLastNode(TreeAuswertungen))
+    End Sub
+
+    ''' <summary>
+    ''' Selects node in the report tree; Nothing, from a search or a click without a hit, keeps
+    ''' the selection.
+    ''' </summary>
+    Private Sub Select_Node(ByVal node As TreeNode)
         If node IsNot Nothing Then TreeAuswertungen.SelectedNode = node
     End Sub
 

@@ -85,13 +85,14 @@ Public Class frmReportViewer
                 crParameterValues = crParameterFieldDefinition.CurrentValues
                 crParameterDiscreteValue = New CrystalDecisions.Shared.ParameterDiscreteValue
                 ' The value takes the parameter's type: a number, a yes/no value, or text.
+                Dim sValue As String = Trim(aP(1))
                 Select Case crParameterFieldDefinition.ParameterValueKind
                     Case CrystalDecisions.Shared.ParameterValueKind.NumberParameter, CrystalDecisions.Shared.ParameterValueKind.CurrencyParameter
-                        crParameterDiscreteValue.Value = CDbl(Trim(aP(1)))
+                        crParameterDiscreteValue.Value = CDbl(sValue)
                     Case CrystalDecisions.Shared.ParameterValueKind.BooleanParameter
-                        crParameterDiscreteValue.Value = CBool(Trim(aP(1)))
+                        crParameterDiscreteValue.Value = CBool(sValue)
                     Case Else
-                        crParameterDiscreteValue.Value = Trim(aP(1))
+                        crParameterDiscreteValue.Value = sValue
                 End Select
                 crParameterValues.Add(crParameterDiscreteValue)
                 crParameterFieldDefinition.ApplyCurrentValues(crParameterValues)

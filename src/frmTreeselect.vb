@@ -124,10 +124,11 @@ Public Class frmTreeselect
                 If _ShftKey Then ClearChecksRecursive(Me.TreeStruktur.Nodes)
                 Dim startNode As TreeNode = New TreeNode()
                 Dim endNode As TreeNode = New TreeNode()
+                Dim siblings As TreeNodeCollection = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes)
                 ' The range only covers children of the selected node's parent, or the roots. If the
                 ' anchor sits on another level, it runs from the first sibling to the clicked node.
                 If _prevNode.Level <> TreeStruktur.SelectedNode.Level Then
-                    startNode = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes)(0)
+                    startNode = siblings(0)
                     endNode = e.Node
                 Else
                     startNode = If(_prevNode.Index < TreeStruktur.SelectedNode.Index, _prevNode, TreeStruktur.SelectedNode)
@@ -136,7 +137,7 @@ Public Class frmTreeselect
 
                 Dim x As Integer = startNode.Index
                 While x <= endNode.Index
-                    Dim currNode As TreeNode = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes).Item(x)
+                    Dim currNode As TreeNode = siblings.Item(x)
                     currNode.Checked = True
                     x = Math.Max(x + 1, x - 1)
                 End While

@@ -84,10 +84,9 @@ Public Class frmcrreporting
                     ' An empty CurrentUser adds no user-ID entry.
                     If CurrentUser <> "" Then param &= "|Benutzer-ID = " & CurrentUser.ToString
                     Try
-                        ' Crystal formula text must be a quoted string literal, so each quote in it
-                        ' becomes Chr(39). A report without Param1 throws on lookup, and the field is
-                        ' then left unchanged.
-                        formulaFields("Param1").Text = "'" & Replace(param, "'", "' & Chr(39) & '") & "'"
+                        ' A report without Param1 throws on lookup, and the field is then left
+                        ' unchanged.
+                        formulaFields("Param1").Text = CRStringLiteral(param)
                     Catch ex As Exception
                         'Nix machen
                     End Try
@@ -95,13 +94,13 @@ Public Class frmcrreporting
                 End If
 
                 Try
-                    formulaFields("Titel1").Text = "'" & Replace(auswertung.TitelZeile1, "'", "' & Chr(39) & '") & "'"
+                    formulaFields("Titel1").Text = CRStringLiteral(auswertung.TitelZeile1)
                 Catch ex As Exception
                     'Nix machen
                 End Try
 
                 Try
-                    formulaFields("Titel2").Text = "'" & Replace(auswertung.TitelZeile2, "'", "' & Chr(39) & '") & "'"
+                    formulaFields("Titel2").Text = CRStringLiteral(auswertung.TitelZeile2)
                 Catch ex As Exception
                     'Nix machen
                 End Try
@@ -152,6 +151,14 @@ Public Class frmcrreporting
         End If
 
     End Sub
+
+    ''' <summary>
+    ''' Crystal formula text must be a quoted string literal, so each quote in the text becomes
+    ''' Chr(39), as in TranslateStringToCRFormula: "a'b" gives 'a' &amp; Chr(39) &amp; 'b'.
+    ''' </summary>
+    Private Function CRStringLiteral(ByVal text As String) As String
+        Return "'" & Replace(text, "'", "' & Chr(39) & '") & "'"
+    End Function
 
     ''' <summary>
     ''' Example: "a'b" and "c" on separate lines give '' &amp; Chr(10) &amp; Chr(13) &amp; 'a' &amp;
