@@ -127,10 +127,10 @@ Partial Public Class FrmReportSelect
             If sTmp = "" Then Exit Sub
 
             Dim ParamNr As Integer
-            Dim OPNr As String
-            Dim ValueNr As String
+            Dim BezeichnungOP As String
+            Dim BezeichnungParam As String
 
-            Dim sParamArray As String()
+            Dim sValueArray As String()
             Dim BezeichnungValue As String
             Dim BezeichnungAndOr As String
 
@@ -144,42 +144,39 @@ Partial Public Class FrmReportSelect
 
             Init_Params(False)
 
-            ' Sections are stored as andor|param|op|value. The variables take them in that order:
-            ' Bezeichnung holds the and/or section and AndOr holds the value section. Fewer than
-            ' four sections throws, and the catch ends the restore silently.
+            ' Sections are stored as andor|param|op|value. Fewer than four sections throws, and the
+            ' catch ends the restore silently.
             sArray = sTmp.Split("|")
-            Bezeichnung = sArray(0)
-            OP = sArray(1)
-            Value = sArray(2)
-            AndOr = sArray(3)
+            AndOr = sArray(0)
+            Bezeichnung = sArray(1)
+            OP = sArray(2)
+            Value = sArray(3)
 
             ' Walks positions 6 down to 0, so each section needs at least seven ";"-separated
             ' entries. Entries at the same index across sections belong to the same row.
             i = 6
             Do Until i < 0
 
-                sParamArray = AndOr.ToString.Split(";")
+                sValueArray = Value.Split(";")
 
                 ' An entry like "3~" (single-digit number, empty text) is only two characters
                 ' long, so rows with an empty value are skipped.
-                If sParamArray(i).ToString.Length > 2 Then
+                If sValueArray(i).Length > 2 Then
 
-                    Dim tmp() As String = sParamArray(i).Split("~")
+                    Dim tmp() As String = sValueArray(i).Split("~")
                     ParamNr = CInt(tmp(0))
                     BezeichnungValue = tmp(1)
 
-                    tmp = OP.Split(";")
-                    ' ValueNr receives the cbparam text and OPNr the cbop text. Each is applied to
-                    ' the control of the same prefix below.
-                    ValueNr = tmp(i).Split("~")(1)
+                    tmp = Bezeichnung.Split(";")
+                    BezeichnungParam = tmp(i).Split("~")(1)
 
-                    tmp = Value.Split(";")
-                    OPNr = tmp(i).Split("~")(1)
+                    tmp = OP.Split(";")
+                    BezeichnungOP = tmp(i).Split("~")(1)
 
                     ' The and/or section has no entry for the last row, so position i reads and/or
                     ' entry i - 1. For i of 0, BezeichnungAndOr keeps what it last held.
                     If i > 0 Then
-                        tmp = Bezeichnung.Split(";")
+                        tmp = AndOr.Split(";")
                         BezeichnungAndOr = tmp(i - 1).Split("~")(1)
                     End If
 
@@ -191,67 +188,67 @@ Partial Public Class FrmReportSelect
 
                     ' Item(0) throws if no control has this name, which ends the restore through
                     ' the catch.
-                    Dim cb_op As ComboBox = CType(l.Item(0), ComboBox)
+                    Dim cb As ComboBox = CType(l.Item(0), ComboBox)
 
                     found = False
 
                     ' The loop does not stop at the first match, so with duplicate items the last
                     ' one is selected.
-                    For k As Integer = 0 To cb_op.Items.Count - 1
-                        If cb_op.Items(k).ToString = ValueNr Then
-                            cb_op.SelectedIndex = k
+                    For k As Integer = 0 To cb.Items.Count - 1
+                        If cb.Items(k).ToString = BezeichnungParam Then
+                            cb.SelectedIndex = k
                             found = True
                         End If
                     Next
                     ' Text not found among the items is typed in as free text.
-                    If found = False Then cb_op.Text = ValueNr
+                    If found = False Then cb.Text = BezeichnungParam
 
                     'cbop
                     l.Clear()
                     GetControl(Me, "cbop" & Trim(Str(ParamNr)), l, False)
-                    cb_op = CType(l.Item(0), ComboBox)
+                    cb = CType(l.Item(0), ComboBox)
 
                     found = False
 
-                    For k As Integer = 0 To cb_op.Items.Count - 1
-                        If cb_op.Items(k).ToString = OPNr Then
-                            cb_op.SelectedIndex = k
+                    For k As Integer = 0 To cb.Items.Count - 1
+                        If cb.Items(k).ToString = BezeichnungOP Then
+                            cb.SelectedIndex = k
                             found = True
                         End If
                     Next
-                    If found = False Then cb_op.Text = OPNr
+                    If found = False Then cb.Text = BezeichnungOP
 
                     'cbvalue
                     l.Clear()
                     GetControl(Me, "cbvalue" & Trim(Str(ParamNr)), l, False)
-                    cb_op = CType(l.Item(0), ComboBox)
+                    cb = CType(l.Item(0), ComboBox)
 
                     found = False
 
-                    For k As Integer = 0 To cb_op.Items.Count - 1
-                        If cb_op.Items(k).ToString = BezeichnungValue Then
-                            cb_op.SelectedIndex = k
+                    For k As Integer = 0 To cb.Items.Count - 1
+                        If cb.Items(k).ToString = BezeichnungValue Then
+                            cb.SelectedIndex = k
                             found = True
                         End If
                     Next
-                    If found = False Then cb_op.Text = BezeichnungValue
+                    If found = False Then cb.Text = BezeichnungValue
 
                     'cbandor
                     l.Clear()
                     GetControl(Me, "cbandor" & Trim(Str(ParamNr)), l, False)
 
-                    cb_op = CType(l.Item(0), ComboBox)
+                    cb = CType(l.Item(0), ComboBox)
 
                     found = False
 
-                    For k As Integer = 0 To cb_op.Items.Count - 1
-                        If cb_op.Items(k).ToString = BezeichnungAndOr Then
-                            cb_op.SelectedIndex = k
+                    For k As Integer = 0 To cb.Items.Count - 1
+                        If cb.Items(k).ToString = BezeichnungAndOr Then
+                            cb.SelectedIndex = k
                             found = True
                         End If
                     Next
 
-                    If found = False Then cb_op.Text = BezeichnungAndOr
+                    If found = False Then cb.Text = BezeichnungAndOr
 
                 End If
 
