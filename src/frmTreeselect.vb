@@ -43,9 +43,9 @@ Public Class frmTreeselect
 
         Select Case Paramtype
             Case "OESelectSingle", "OESelectMulti"
-                Dim [Cdate] As Date
-                [Cdate] = New Date(2099, 12, 31)
-                oetree.Load_Treeview(TreeStruktur, [Cdate])
+                Dim per As Date
+                per = New Date(2099, 12, 31)
+                oetree.Load_Treeview(TreeStruktur, per)
             Case Else
                 oetree.Load_Treeview(TreeStruktur, Paramtype)
         End Select
@@ -98,13 +98,13 @@ Public Class frmTreeselect
 
             ' ModifierKeys is compared as an exact set. With Alt or any other extra key held, all
             ' three flags are false and the click counts as a plain click.
-            Dim _ShiftKey As Boolean = (Control.ModifierKeys = (Keys.Shift Or Keys.Control))
+            Dim _ShiftCtrlKey As Boolean = (Control.ModifierKeys = (Keys.Shift Or Keys.Control))
             Dim _CtrlKey As Boolean = (Control.ModifierKeys = Keys.Control)
-            Dim _ShftKey As Boolean = (Control.ModifierKeys = Keys.Shift)
+            Dim _ShiftKey As Boolean = (Control.ModifierKeys = Keys.Shift)
 
             ' A plain click drops the whole multi-selection and leaves only the clicked node
             ' checked.
-            If Not _ShiftKey AndAlso Not _CtrlKey AndAlso Not _ShftKey Then
+            If Not _ShiftCtrlKey AndAlso Not _CtrlKey AndAlso Not _ShiftKey Then
                 'Current Node is selected, so uncheck all other nodes
                 ClearChecksRecursive(Me.TreeStruktur.Nodes)
                 e.Node.Checked = True
@@ -119,11 +119,11 @@ Public Class frmTreeselect
                 TreeStruktur.SelectedNode = e.Node
             End If
 
-            If _ShftKey OrElse _ShiftKey Then
+            If _ShiftKey OrElse _ShiftCtrlKey Then
                 'Handle Multi Select Using SHIFT Key; this will also handle SHIFT+CTRL keys
-                If _ShftKey Then ClearChecksRecursive(Me.TreeStruktur.Nodes)
-                Dim startNode As TreeNode = New TreeNode()
-                Dim endNode As TreeNode = New TreeNode()
+                If _ShiftKey Then ClearChecksRecursive(Me.TreeStruktur.Nodes)
+                Dim startNode As TreeNode
+                Dim endNode As TreeNode
                 Dim siblings As TreeNodeCollection = If(TreeStruktur.SelectedNode.Parent Is Nothing, TreeStruktur.Nodes, TreeStruktur.SelectedNode.Parent.Nodes)
                 ' The range only covers children of the selected node's parent, or the roots. If the
                 ' anchor sits on another level, it runs from the first sibling to the clicked node.
@@ -139,7 +139,7 @@ Public Class frmTreeselect
                 While x <= endNode.Index
                     Dim currNode As TreeNode = siblings.Item(x)
                     currNode.Checked = True
-                    x = Math.Max(x + 1, x - 1)
+                    x += 1
                 End While
             End If
         Catch ex As Exception
@@ -152,11 +152,11 @@ Public Class frmTreeselect
             Exit Sub
         End If
 
-        Dim _ShiftKey As Boolean = (Control.ModifierKeys = (Keys.Shift Or Keys.Control))
+        Dim _ShiftCtrlKey As Boolean = (Control.ModifierKeys = (Keys.Shift Or Keys.Control))
         Dim _CtrlKey As Boolean = (Control.ModifierKeys = Keys.Control)
-        Dim _ShftKey As Boolean = (Control.ModifierKeys = Keys.Shift)
+        Dim _ShiftKey As Boolean = (Control.ModifierKeys = Keys.Shift)
 
-        If Not _ShiftKey AndAlso Not _CtrlKey AndAlso Not _ShftKey Then
+        If Not _ShiftCtrlKey AndAlso Not _CtrlKey AndAlso Not _ShiftKey Then
             e.Node.Checked = True
             TreeStruktur.SelectedNode = e.Node
             Exit Sub
@@ -201,10 +201,6 @@ Public Class frmTreeselect
 
             e.Node.BackColor = If(e.Node.Checked, SelectedBackColor, SystemColors.Window)
             e.Node.ForeColor = If(e.Node.Checked, SelectedForeColor, Me.ForeColor)
-
-            If e.Node.Checked Then
-                Dim _objtype = e.Node.Tag.GetType()
-            End If
 
         Catch ex As Exception
 
