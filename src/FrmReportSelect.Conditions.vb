@@ -6,13 +6,11 @@ Partial Public Class FrmReportSelect
     Inherits System.Windows.Forms.Form
 
     Private Function get_where(ByVal nr As Integer, Optional ByVal fixparam As Boolean = False, Optional ByVal wdbfeld As String = "", Optional ByVal wop As String = "", Optional ByVal wvalue As String = "", Optional ByVal wparamtyp As String = "") As String
-        Dim cbparam As New ComboBox
-        Dim cbOp As New ComboBox
-        Dim cbValue As New ComboBox
-        Dim dbfeld, Op, Value As String
+        Dim cbparam As ComboBox
+        Dim cbOp As ComboBox
+        Dim cbValue As ComboBox
+        Dim dbfeld, Op As String
         Dim Value2 As String = ""
-        dbfeld = ""
-        Op = cbOp.Text
         Dim paramtyp As String = ""
         If Not fixparam Then
 
@@ -27,22 +25,22 @@ Partial Public Class FrmReportSelect
             cbValue = CtrlList(0)
             dr = Findrow(cbparam.Text)
             Op = cbOp.Text
-            Dim reportfieldsComplete As String = dr("Paramtype").ToString
-            Dim datenfelder2 As String() = reportfieldsComplete.Split(";")
+            Dim paramtypComplete As String = dr("Paramtype").ToString
+            Dim paramtypen As String() = paramtypComplete.Split(";")
             Dim dbfeldComplete As String = dr("dbfeldname").ToString
             Dim datenfelder As String() = dbfeldComplete.Split(";")
             If datenfelder.Length > 1 And cbValue.SelectedIndex > -1 Then
                 Value2 = cbValue.SelectedValue
                 dbfeld = datenfelder(0)
-                paramtyp = datenfelder2(0)
+                paramtyp = paramtypen(0)
             Else
                 Value2 = cbValue.Text
                 If datenfelder.Length > 1 Then
                     dbfeld = datenfelder(1)
-                    paramtyp = datenfelder2(1)
+                    paramtyp = paramtypen(1)
                 Else
                     dbfeld = datenfelder(0)
-                    paramtyp = datenfelder2(0)
+                    paramtyp = paramtypen(0)
                 End If
             End If
         Else
@@ -122,19 +120,8 @@ Partial Public Class FrmReportSelect
     End Function
 
     Private Function get_where_fix(ByVal nr As Integer, Optional ByVal fixparam As Boolean = False, Optional ByVal wdbfeld As String = "", Optional ByVal wop As String = "", Optional ByVal wvalue As String = "", Optional ByVal wparamtyp As String = "") As String
-        Dim cbparam As New ComboBox
-        Dim cbOp As New ComboBox
-        Dim cbValue As New ComboBox
-        Dim dbfeld, Op, Value As String
-        Dim Value2 As String = ""
-        dbfeld = ""
-        Op = cbOp.Text
-        Dim paramtyp As String = ""
-
-        dbfeld = wdbfeld
-        Op = wop
-        Value2 = wvalue
-        paramtyp = wparamtyp
+        Dim Value2 As String = wvalue
+        Dim paramtyp As String = wparamtyp
 
         Select Case UCase(paramtyp)
             Case "VARCHAR", "STRING", "CHAR"
@@ -216,13 +203,9 @@ Partial Public Class FrmReportSelect
     Private Sub cbvalue1_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbvalue1.DropDown, cbvalue2.DropDown, cbvalue3.DropDown, cbvalue4.DropDown, cbvalue5.DropDown, cbvalue6.DropDown, cbvalue7.DropDown
         Try
 
-            Dim nr As Integer
-            Dim sparamnr As String = ParamNr(sender.name)
-
-            nr = sparamnr
-            Dim cbparam As New ComboBox
-            Dim cbOp As New ComboBox
-            Dim cbValue As New ComboBox
+            Dim nr As Integer = ParamNr(sender.name)
+            Dim cbparam As ComboBox
+            Dim cbValue As ComboBox
             CtrlList.Clear()
             GetControl(Me, "cbparam" & Trim(Str(nr)), CtrlList, False)
             cbparam = CtrlList(0)
@@ -231,7 +214,6 @@ Partial Public Class FrmReportSelect
             cbValue = CtrlList(0)
             dr = Findrow(cbparam.Text)
             If dr("Paramtype") = "Datum" Then
-                Dim p As Point = cbValue.PointToClient(Cursor.Position)
                 Dim newdate As New frmCalendar
                 newdate.StartPosition = FormStartPosition.Manual
                 newdate.Location = Cursor.Position
@@ -251,7 +233,6 @@ Partial Public Class FrmReportSelect
                 newdate.Dispose()
             End If
             If dr("Feldbezug") = "OESelectSingle" Or dr("Feldbezug") = "OESelectMulti" Or dr("Feldbezug") = "OEMa" Then
-                Dim p As Point = cbValue.PointToClient(Cursor.Position)
                 Dim opentreemulti As New frmTreeselect(dr("Feldbezug"))
                 opentreemulti.StartPosition = FormStartPosition.Manual
                 opentreemulti.Location = Cursor.Position
