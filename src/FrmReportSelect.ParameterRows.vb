@@ -14,8 +14,7 @@ Partial Public Class FrmReportSelect
     ''' exception on one box is swallowed so the other boxes are still set.
     ''' </summary>
     Private Sub SetControl_Tabledata(ByVal ctrlname As String, ByVal visible As Boolean, ByVal enabled As Boolean, ByVal inhalt As String)
-        Dim Tbl As New DataTable
-        Tbl = auswertungen.get_rptparam_values(inhalt)
+        Dim Tbl As DataTable = auswertungen.get_rptparam_values(inhalt)
         CtrlList.Clear()
         GetControl(Me, ctrlname, CtrlList, False)
         For Each ctlcombo As ComboBox In CtrlList
@@ -39,7 +38,7 @@ Partial Public Class FrmReportSelect
     ''' Items(0) always exists.
     ''' </summary>
     Public Sub Set_Value(ByVal name As String, ByVal int As Integer, ByVal values As String)
-        Dim words() As String = values.Split(CType(";", Char))
+        Dim words() As String = values.Split(";"c)
         CtrlList.Clear()
         GetControl(Me, name & int.ToString, CtrlList, False)
         For Each combo As ComboBox In CtrlList
@@ -101,10 +100,9 @@ Partial Public Class FrmReportSelect
                     If Len(row.Item("Defaultvalue")) > 3 Then
                         If (row.Item("defaultvalue").ToString.Substring(0, 1) = "@") Then
                             s = Get_Param1(CStr(row.Item("defaultvalue")))
-                            SetControl("cbvalue" & cnt.ToString, True, CBool(row.Item("editable")), Get_Param1(CStr(row.Item("defaultvalue"))))
+                            SetControl("cbvalue" & cnt.ToString, True, CBool(row.Item("editable")), s)
                         Else
                             If UCase(row.Item("defaultvalue").ToString.Substring(0, 3)) = "SP_" Then  'Ausführung der Store Prozedur
-                                s = Get_Param1(CStr(row.Item("defaultvalue")))
                                 SetControl_Tabledata("cbvalue" & cnt.ToString, True, CBool(row.Item("editable")), CStr(row.Item("defaultvalue")))
                             Else
                                 s = CStr(row.Item("defaultvalue"))
@@ -243,16 +241,14 @@ Partial Public Class FrmReportSelect
                 If dr.Item("Editable") = False Then ctlcombo1.Enabled = False Else ctlcombo1.Enabled = True
                 If dr.Item("Feldbezug").ToString <> "" Then 'Abfüllen der Comboboxen
                     If UCase(Strings.Left(dr.Item("feldbezug").ToString, 3)) = "SP_" Then  'Ausführung der Store Prozedur
-                        Dim tblGlobal As New DataTable
-                        tblGlobal = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))
+                        Dim tblGlobal As DataTable = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))
                         ctlcombo1.DataSource = Nothing
                         ctlcombo1.Items.Clear()
                         ctlcombo1.DataSource = tblGlobal
                         ctlcombo1.DisplayMember = "Bezeichnung"
                         ctlcombo1.ValueMember = "KeyValue"
                     ElseIf dr.Item("Feldbezug").ToString <> "" Then 'Aufbauen Values für Combobox Lookup
-                        Dim words() As String = dr.Item("Feldbezug").ToString.Split(CType(";", Char))
-                        Dim test As String = "cbvalue" & Me.s
+                        Dim words() As String = dr.Item("Feldbezug").ToString.Split(";"c)
                         ctlcombo1.DataSource = Nothing
                         ctlcombo1.Items.Clear()
 
@@ -277,7 +273,7 @@ Partial Public Class FrmReportSelect
     End Function
 
     Private Sub cbparam1_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cbparam7.SelectedIndexChanged, cbparam6.SelectedIndexChanged, cbparam5.SelectedIndexChanged, cbparam4.SelectedIndexChanged, cbparam3.SelectedIndexChanged, cbparam2.SelectedIndexChanged, cbparam1.SelectedIndexChanged
-        Dim s As String, SN As String
+        Dim SN As String
         ' While On_Load is True, filling the boxes must not reload operators or values.
         If On_Load = True Then Exit Sub
 
@@ -285,7 +281,6 @@ Partial Public Class FrmReportSelect
 
         Me.PictureBox1.Visible = False
         SN = ParamNr(CStr(sender.name)) 'Holt die Nummer der Box aus Name
-        s = "cbop" & SN
 
 
         ' The row is found by the parameter's displayed name, not by the index chosen in the box.
@@ -295,19 +290,17 @@ Partial Public Class FrmReportSelect
         GetControl(Me, "cbop" & SN, CtrlList, False)
         For Each ctlcombo As ComboBox In CtrlList
             ctlcombo.Items.Clear()
-            splits = dr.Item("Operator").ToString.Split(CType(";", Char))
-            For Each effen As String In splits
-                ctlcombo.Items.Add(effen)
-            Next effen
+            splits = dr.Item("Operator").ToString.Split(";"c)
+            For Each op As String In splits
+                ctlcombo.Items.Add(op)
+            Next op
             ' Split always returns at least one element, so index 0 exists. The first operator is
             ' preselected.
             ctlcombo.SelectedIndex = 0
         Next
         If dr.Item("Feldbezug").ToString <> "" Then 'Abfüllen der Comboboxen
             If UCase(Strings.Left(dr.Item("feldbezug").ToString, 3)) = "SP_" Then  'Ausführung der Store Prozedur
-                Dim tblGlobal As DataTable
-                tblGlobal = New DataTable()
-                tblGlobal = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))
+                Dim tblGlobal As DataTable = auswertungen.get_rptparam_values(CStr(dr.Item("Feldbezug")))
 
 
                 CtrlList.Clear()
@@ -322,8 +315,7 @@ Partial Public Class FrmReportSelect
                     ctlcombo.ValueMember = "KeyValue"
                 Next
             ElseIf dr.Item("Feldbezug").ToString <> "" Then 'Aufbauen Values für Combobox Lookup
-                Dim words() As String = dr.Item("Feldbezug").ToString.Split(CType(";", Char))
-                Dim test As String = "cbvalue" & SN
+                Dim words() As String = dr.Item("Feldbezug").ToString.Split(";"c)
                 CtrlList.Clear()
                 GetControl(Me, "cbvalue" & SN, CtrlList, False)
                 For Each ctlcombo As ComboBox In CtrlList
