@@ -228,12 +228,12 @@ Partial Public Class FrmReportSelect
             cbop = Item.Text
         Next
 
-        Dim lastcall As Boolean = False
+        Dim useSelectedValue As Boolean = False
 
         For Each row As DataRow In auswertungen.AuswertungParameter.Rows
             If row("bezeichnung") = cbparam Then
                 If UCase(row("Paramtype")) = "INT;VARCHAR" Then
-                    lastcall = True
+                    useSelectedValue = True
                 End If
             End If
         Next
@@ -241,7 +241,7 @@ Partial Public Class FrmReportSelect
         CtrlList.Clear()
         GetControl(Me, "cbvalue" & Itemnr.ToString, CtrlList, False)
         For Each Item As ComboBox In CtrlList
-            If lastcall = True Then
+            If useSelectedValue = True Then
                 sqlvalue = Item.SelectedValue
                 cbvalue = Item.Text
             Else
@@ -253,15 +253,14 @@ Partial Public Class FrmReportSelect
 
         For Each row As DataRow In auswertungen.AuswertungParameter.Rows
             If row("bezeichnung") = cbparam Then
-                Dim sValue As String = sqlvalue
-                sValue = get_where_fix(-1, True, row("DBfeldname"), row("Operator"), sValue, row("paramtype"))
+                Dim sValue As String = get_where_fix(-1, True, row("DBfeldname"), row("Operator"), sqlvalue, row("paramtype"))
 
                 If UCase(row("Paramtype")) = "DATEPART" Then
 
-                    Dim pp() As String = row("param_name").ToString.Split(";")
+                    Dim paramNames() As String = row("param_name").ToString.Split(";")
 
-                    ParamCollection.Add(New Auswertung.RptParams(pp(0), paramvalue1))
-                    ParamCollection.Add(New Auswertung.RptParams(pp(1), paramvalue2))
+                    ParamCollection.Add(New Auswertung.RptParams(paramNames(0), paramvalue1))
+                    ParamCollection.Add(New Auswertung.RptParams(paramNames(1), paramvalue2))
                     auswertungen.ParamCollection.Add(cbparam & " " & cbop & " " & sqlvalue)
 
 
