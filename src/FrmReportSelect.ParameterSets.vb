@@ -394,7 +394,7 @@ Partial Public Class FrmReportSelect
         Dim nDelta As Double
         Dim strDate As String
         Dim y As Date
-        Dim dtDateDouble As Date
+        Dim dtDay As Date
 
         Select Case UCase(inputvalue)
             ' Weekday with Monday first counts Sunday as 7. On a Wednesday (3) the delta is -3,
@@ -406,20 +406,20 @@ Partial Public Class FrmReportSelect
                 'now add the delta to it, so you'll get back to Sunday
                 dtDate = Now.AddDays(nDelta)
                 ' The round trip through ToShortDateString drops the time of day.
-                dtDateDouble = dtDate.ToShortDateString
-                dtDateDouble = dtDateDouble.AddDays(1)
+                dtDay = dtDate.ToShortDateString
+                dtDay = dtDay.AddDays(1)
 
-                strParam = dtDateDouble.ToShortDateString
+                strParam = dtDay.ToShortDateString
 
             Case "@LASTOFACTWEEK"
                 'Algorithm to Get the last of Act Week Date
 
                 nDelta = -1 * Weekday(Now, FirstDayOfWeek.Monday) + 6
                 dtDate = Now.AddDays(nDelta)
-                dtDateDouble = dtDate.ToShortDateString
-                dtDateDouble = dtDateDouble.AddDays(1)
+                dtDay = dtDate.ToShortDateString
+                dtDay = dtDay.AddDays(1)
 
-                strParam = dtDateDouble.ToShortDateString
+                strParam = dtDay.ToShortDateString
 
             Case "@FIRSTOFACTMONTH"
                 'Algorithm to Get the first of Act Month Date
@@ -459,10 +459,10 @@ Partial Public Class FrmReportSelect
                 nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday)
                 'now add the delta to it, so you'll get back to Sunday
                 dtDate = y.AddDays(nDelta)
-                dtDateDouble = dtDate.ToShortDateString
-                dtDateDouble = dtDateDouble.AddDays(1)
+                dtDay = dtDate.ToShortDateString
+                dtDay = dtDay.AddDays(1)
 
-                strParam = dtDateDouble.ToShortDateString
+                strParam = dtDay.ToShortDateString
 
             Case "@LASTOFLASTWEEK"
                 'Algorithm to Get the last of Last Week Date
@@ -470,10 +470,10 @@ Partial Public Class FrmReportSelect
                 y = Now.AddDays(-7)
                 nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday) + 6
                 dtDate = y.AddDays(nDelta)
-                dtDateDouble = dtDate.ToShortDateString
-                dtDateDouble = dtDateDouble.AddDays(1)
+                dtDay = dtDate.ToShortDateString
+                dtDay = dtDay.AddDays(1)
 
-                strParam = dtDateDouble.ToShortDateString
+                strParam = dtDay.ToShortDateString
 
             Case "@FIRSTOFLASTMONTH"
                 'Algorithm to Get the first of Last Month Date
