@@ -288,8 +288,7 @@ Public Class clsOETree
         For Each orow As DataRow In treedata_for_search.Rows
             If InStr(UCase(orow("Bezeichnung")), UCase(SearchString)) > 0 _
             Or InStr(UCase(If(orow.Table.Columns.Contains("ErweiterteSuche"), orow("ErweiterteSuche").ToString, "")), UCase(SearchString)) > 0 Then
-                Dim otreenode As New TreeNode
-                otreenode = Treesearch.Nodes.Add(orow("Bezeichnung"))
+                Dim otreenode As TreeNode = Treesearch.Nodes.Add(orow("Bezeichnung"))
                 otreenode.Tag = orow("id")
             End If
         Next

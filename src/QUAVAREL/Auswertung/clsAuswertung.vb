@@ -68,7 +68,7 @@ Partial Public Class clsAuswertung
     ''' </summary>
     Private Function Read_Auswertungen() As DataTable
         Dim scmd As SqlCommand = New SqlCommand
-        Dim sdtPersonal As New DataTable
+        Dim sdtAuswertungen As New DataTable
         Dim sdap As New SqlDataAdapter(scmd)
 
         With scmd
@@ -81,11 +81,11 @@ Partial Public Class clsAuswertung
                     4, ParameterDirection.Input, True, 10, 0, _
                     "", DataRowVersion.Proposed, _
                     clsmitarbeiter.iMitarbeiternr.Value))
-                sdap.Fill(sdtPersonal)
+                sdap.Fill(sdtAuswertungen)
                 ' Clearing first keeps the fresh result at Tables(0) on repeated calls.
                 ' Get_Auswertungen, Load_Treeview and the search all read index 0.
                 Auswertungen.Tables.Clear()
-                Auswertungen.Tables.Add(sdtPersonal)
+                Auswertungen.Tables.Add(sdtAuswertungen)
             Catch ex As Exception
                 Throw New Exception("clsAuswertung::" & scmd.CommandText & "::Error occured." & ex.Message, ex)
             Finally
@@ -407,7 +407,6 @@ Partial Public Class clsAuswertung
             ' This is a case-insensitive substring match. An empty SearchString matches every row,
             ' because InStr returns 1 for an empty search text.
             If InStr(UCase(adatarow("Bezeichnung")), UCase(SearchString)) > 0 Then
-                acell = New TreeNode
                 ' Treesearch keeps one node per match in table row order, and that order is the
                 ' stepping order for next and previous.
                 acell = Treesearch.Nodes.Add(adatarow("Bezeichnung"))
