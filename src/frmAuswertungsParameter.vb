@@ -118,8 +118,7 @@ Public Class frmAuswertungsParameter
 
         If row("Feldbezug").ToString <> "" Then
             If UCase(Strings.Left(row("feldbezug").ToString, 3)) = "SP_" Then
-                Dim dt As New DataTable
-                dt = get_rptparam_values(CType(row("Feldbezug"), String))
+                Dim dt As DataTable = get_rptparam_values(CType(row("Feldbezug"), String))
                 str = "cbvalue" & par
                 l.Clear()
                 GetControl(Me, str, l)
@@ -219,14 +218,14 @@ Public Class frmAuswertungsParameter
     End Function
 
     Private Sub cboxand1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboxor4.CheckedChanged, cboxor3.CheckedChanged, cboxor2.CheckedChanged, cboxor1.CheckedChanged, cboxand4.CheckedChanged, cboxand3.CheckedChanged, cboxand2.CheckedChanged, cboxand1.CheckedChanged
-        Dim separate As String = CType(sender.name, String)
+        Dim nr As String = CType(sender.name, String)
         l.Clear()
-        separate = separate.Substring(Len(separate) - 1, 1)
+        nr = nr.Substring(Len(nr) - 1, 1)
         Dim ctrltoReset As String = ""
         If sender.name.ToString.IndexOf("and") > 0 Then
-            ctrltoReset = "cboxor" & separate
+            ctrltoReset = "cboxor" & nr
         Else
-            ctrltoReset = "cboxand" & separate
+            ctrltoReset = "cboxand" & nr
         End If
         GetControl(Me, ctrltoReset, l)
         ' Only a box that is checked clears its partner, so the partner's own handler does not
@@ -234,34 +233,34 @@ Public Class frmAuswertungsParameter
         For Each con As CheckBox In l
             If sender.Checked Then con.Checked = False
         Next
-        separate = separate + 1
-        ctrltoReset = "cbparam" & separate
+        nr = nr + 1
+        ctrltoReset = "cbparam" & nr
         l.Clear()
         GetControl(Me, ctrltoReset, l)
         For Each con As ComboBox In l
             con.Enabled = True
         Next
-        ctrltoReset = "cbop" & separate
+        ctrltoReset = "cbop" & nr
         l.Clear()
         GetControl(Me, ctrltoReset, l)
         For Each con As ComboBox In l
             con.Enabled = True
         Next
-        ctrltoReset = "cbvalue" & separate
+        ctrltoReset = "cbvalue" & nr
         l.Clear()
         GetControl(Me, ctrltoReset, l)
         For Each con As ComboBox In l
             con.Enabled = True
         Next
 
-        ctrltoReset = "cboxand" & separate
+        ctrltoReset = "cboxand" & nr
         l.Clear()
         GetControl(Me, ctrltoReset, l)
         For Each con As CheckBox In l
             con.Enabled = True
         Next
 
-        ctrltoReset = "cboxor" & separate
+        ctrltoReset = "cboxor" & nr
         l.Clear()
         GetControl(Me, ctrltoReset, l)
         For Each con As CheckBox In l
@@ -295,15 +294,13 @@ Public Class frmAuswertungsParameter
     'cbparam1 - Parameter, cbop1 - Operator, cbvalue1 - Wert
     Private Function get_where(ByVal nr As Integer) As String
         Dim ctrlName As String
-        Dim cbp As New ComboBox
-        Dim cbo As New ComboBox
-        Dim cbv As New ComboBox
+        Dim cbp As ComboBox
+        Dim cbo As ComboBox
+        Dim cbv As ComboBox
         Dim row As DataRow
-        Dim key As String
         Dim opr As String
-        Dim val As String
+        Dim dbfeld As String
         Dim wert As String = ""
-        val = ""
         l.Clear()
         ctrlName = "cbparam" & Trim(Str(nr))
         GetControl(Me, ctrlName, l)
@@ -321,24 +318,23 @@ Public Class frmAuswertungsParameter
 
 
         row = Findrow(cbp.Text)
-        key = cbo.Text
         opr = GetOperator(row, cbo.Text)
         Dim paramtype As String = ""
         Dim paramtypes() As String = row("Paramtype").ToString.Split(";")
-        Dim feldbezugs() As String = row("dbfeldname").ToString.Split(";")
-        If feldbezugs.Length > 1 And cbv.SelectedIndex > -1 Then
+        Dim dbfelder() As String = row("dbfeldname").ToString.Split(";")
+        If dbfelder.Length > 1 And cbv.SelectedIndex > -1 Then
             wert = CType(cbv.SelectedValue, String)
 
-            val = feldbezugs(0)
+            dbfeld = dbfelder(0)
             paramtype = paramtypes(0)
 
         Else
             wert = cbv.Text
-            If feldbezugs.Length > 1 Then
-                val = feldbezugs(1)
+            If dbfelder.Length > 1 Then
+                dbfeld = dbfelder(1)
                 paramtype = paramtypes(1)
             Else
-                val = feldbezugs(0)
+                dbfeld = dbfelder(0)
                 paramtype = paramtypes(0)
 
             End If
@@ -347,25 +343,25 @@ Public Class frmAuswertungsParameter
 
         Select Case UCase(paramtype)
             Case "VARCHAR", "STRING", "CHAR"
-                Return val & " " & opr & " '" & Replace(wert, "'", "''") & "'"
+                Return dbfeld & " " & opr & " '" & Replace(wert, "'", "''") & "'"
             Case "INTEGER", "INT"
                 Dim n As Long
                 If Long.TryParse(wert, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, n) Then
-                    Return val & " " & opr & " " & n.ToString(Globalization.CultureInfo.InvariantCulture)
+                    Return dbfeld & " " & opr & " " & n.ToString(Globalization.CultureInfo.InvariantCulture)
                 End If
-                Return val & " " & opr & " '" & Replace(wert, "'", "''") & "'"
+                Return dbfeld & " " & opr & " '" & Replace(wert, "'", "''") & "'"
             Case "DATUM"
-                Return val & " " & opr & " '" & Replace(wert, "'", "''") & " 00:00:00'"
+                Return dbfeld & " " & opr & " '" & Replace(wert, "'", "''") & " 00:00:00'"
             Case "DATUM+1"
                 Dim d As Date = CType(wert, Date)
                 d = DateAdd(DateInterval.Day, 1, d)
                 wert = d.ToString("dd.MM.yyyy")
-                Return val & " " & opr & " '" & wert & " 00:00:00'"
+                Return dbfeld & " " & opr & " '" & wert & " 00:00:00'"
             Case "BOOLEAN"
                 If UCase(wert) = "TRUE" Or UCase(wert) = "JA" Then
-                    Return val & " " & opr & " 1"
+                    Return dbfeld & " " & opr & " 1"
                 Else
-                    Return val & " " & opr & " 0"
+                    Return dbfeld & " " & opr & " 0"
                 End If
 
             Case Else
@@ -387,9 +383,8 @@ Public Class frmAuswertungsParameter
             par = par.Substring(Len(par) - 1, 1)
 
             Dim i_par As Integer = CType(par, Integer)
-            Dim cbp As New ComboBox
-            Dim cbv As New ComboBox
-            Dim cb As New ComboBox
+            Dim cbp As ComboBox
+            Dim cbv As ComboBox
             Dim ctrlName As String
             ctrlName = "cbparam" & Trim(Str(i_par))
             l.Clear()
@@ -413,8 +408,8 @@ Public Class frmAuswertungsParameter
                     ctrlName = "cbvalue" & Trim(Str(i_par))
                     l.Clear()
                     GetControl(Me, ctrlName, l)
-                    cbp = CType(l(0), ComboBox)
-                    cbp.Text = CType(clnd.MonthCalendar1.SelectionRange.Start.Date, String)
+                    cbv = CType(l(0), ComboBox)
+                    cbv.Text = CType(clnd.MonthCalendar1.SelectionRange.Start.Date, String)
                 End If
 
             End If
