@@ -49,15 +49,15 @@ Public Class MyFormControls
 
         Try
             lcmd.Parameters.Add(New SqlClient.SqlParameter("@form", SqlDbType.VarChar, 255, ParameterDirection.Input, True, _
-            CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.MyFormname))
+            0, 0, "", DataRowVersion.Proposed, Me.MyFormname))
             lcmd.Parameters.Add(New SqlClient.SqlParameter("@objecttype", SqlDbType.VarChar, 255, ParameterDirection.Input, True, _
-            CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.MySecurityObjecttype))
+            0, 0, "", DataRowVersion.Proposed, Me.MySecurityObjecttype))
             lcmd.Parameters.Add(New SqlClient.SqlParameter("@object", SqlDbType.VarChar, 255, ParameterDirection.Input, True, _
-            CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.MySecurityObject))
+            0, 0, "", DataRowVersion.Proposed, Me.MySecurityObject))
             lcmd.Parameters.Add(New SqlClient.SqlParameter("@objectitem", SqlDbType.VarChar, 255, ParameterDirection.Input, True, _
-            CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, Me.MySecurityObjectItem))
+            0, 0, "", DataRowVersion.Proposed, Me.MySecurityObjectItem))
             lcmd.Parameters.Add(New SqlClient.SqlParameter("@objexists", SqlDbType.Int, 4, ParameterDirection.Output, True, _
-            CType(0, Byte), CType(0, Byte), "", DataRowVersion.Proposed, 0))
+            0, 0, "", DataRowVersion.Proposed, 0))
             lcmd.Connection.Open()
             lcmd.ExecuteNonQuery()
             If lcmd.Parameters("@objexists").Value > 0 Then
