@@ -63,7 +63,6 @@ Public Class frmReportViewer
 
         'Parameterfelder können nur nach dem LOAD des Reports abgefragt werden
         crParameterFieldDefinitions = Rpt.DataDefinition.ParameterFields
-        crParameterDiscreteValue = New CrystalDecisions.Shared.ParameterDiscreteValue
 
         'Parameter ermitteln
         If Trim(param) <> "" Then
@@ -123,7 +122,6 @@ Public Class frmReportViewer
         Dim mySubreportObject As CrystalDecisions.CrystalReports.Engine.SubreportObject
         Dim mySubdatasourceConnections As CrystalDecisions.Shared.DataSourceConnections
         Dim mySubconnectioninfo As CrystalDecisions.Shared.IConnectionInfo
-        mySubreportDocument = New CrystalDecisions.CrystalReports.Engine.ReportDocument
 
         ' Only subreports placed directly in the main report's sections are reached.
         For i = 0 To Rpt.ReportDefinition.Sections.Count - 1

@@ -82,7 +82,7 @@ Public Class frmcrreporting
                     Next
 
                     ' An empty CurrentUser adds no user-ID entry.
-                    If CurrentUser <> "" Then param &= "|Benutzer-ID = " & CurrentUser.ToString
+                    If CurrentUser <> "" Then param &= "|Benutzer-ID = " & CurrentUser
                     Try
                         ' A report without Param1 throws on lookup, and the field is then left
                         ' unchanged.
