@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Reporting20.QUAVAREL.Auswertung
 
-''' <summary>The rules that the jobs rest on.</summary>
+''' <summary>The rules that the workflows rest on.</summary>
 Public Class RuleTests
     Implements IDisposable
 

@@ -1,5 +1,5 @@
-''' <summary>One test a job, driven through the main window's controls.</summary>
-Public Class JobTests
+''' <summary>The program's workflows, each driven through its windows' controls.</summary>
+Public Class WorkflowTests
     Implements IDisposable
 
     Public Sub Dispose() Implements IDisposable.Dispose
