@@ -148,7 +148,7 @@ Partial Public Class FrmReportSelect : Inherits System.Windows.Forms.Form
 
     End Sub
 
-    Private Sub TreeStruktur_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeAuswertungen.MouseDown
+    Private Sub TreeAuswertungen_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TreeAuswertungen.MouseDown
 
         Try
 

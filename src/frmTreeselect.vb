@@ -217,7 +217,7 @@ Public Class frmTreeselect
         End Try
     End Sub
 
-    Private Sub TreeView1_NodeMouseClick(ByVal sender As System.Object, _
+    Private Sub TreeStruktur_NodeMouseClick(ByVal sender As System.Object, _
     ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) _
     Handles TreeStruktur.NodeMouseClick
 
