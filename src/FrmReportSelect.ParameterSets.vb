@@ -392,8 +392,7 @@ Partial Public Class FrmReportSelect
         ' variables for Date manipulation
         Dim dtDate As Date
         Dim nDelta As Double
-        Dim strDate As String
-        Dim y As Date
+        Dim dtLastWeek As Date
         Dim dtDay As Date
 
         Select Case UCase(inputvalue)
@@ -429,8 +428,7 @@ Partial Public Class FrmReportSelect
             Case "@LASTOFACTMONTH"
 
                 'Algorithm to Get the last of Act Month Date
-                strDate = Now.ToShortDateString
-                dtDate = GetLastDayOfMonth(CType(strDate, Date))
+                dtDate = GetLastDayOfMonth(Now)
                 strParam = dtDate.ToShortDateString
 
             Case "@FIRSTOFACTQUARTER"
@@ -454,11 +452,11 @@ Partial Public Class FrmReportSelect
             Case "@FIRSTOFLASTWEEK"
                 'Algorithm to Get the first of Last Week Date
 
-                y = Now.AddDays(-7)
+                dtLastWeek = Now.AddDays(-7)
 
-                nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday)
+                nDelta = -1 * Weekday(dtLastWeek, FirstDayOfWeek.Monday)
                 'now add the delta to it, so you'll get back to Sunday
-                dtDate = y.AddDays(nDelta)
+                dtDate = dtLastWeek.AddDays(nDelta)
                 dtDay = dtDate.ToShortDateString
                 dtDay = dtDay.AddDays(1)
 
@@ -467,9 +465,9 @@ Partial Public Class FrmReportSelect
             Case "@LASTOFLASTWEEK"
                 'Algorithm to Get the last of Last Week Date
 
-                y = Now.AddDays(-7)
-                nDelta = -1 * Weekday(y, FirstDayOfWeek.Monday) + 6
-                dtDate = y.AddDays(nDelta)
+                dtLastWeek = Now.AddDays(-7)
+                nDelta = -1 * Weekday(dtLastWeek, FirstDayOfWeek.Monday) + 6
+                dtDate = dtLastWeek.AddDays(nDelta)
                 dtDay = dtDate.ToShortDateString
                 dtDay = dtDay.AddDays(1)
 
